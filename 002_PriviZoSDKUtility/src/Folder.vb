@@ -1,0 +1,44 @@
+Public Module Folder
+
+    ''' <summary>
+    ''' Initializers run top to bottom, so AppFolder must stay above every field built from it.
+    ''' AppPath needs a trailing backslash, as "C:\Suite\" gives "C:\Suite\Mobile\".
+    ''' </summary>
+    Public ReadOnly AppFolder As String = AppPath
+    Public ReadOnly MobileFolder As String = AppFolder & "Mobile\"
+
+
+    ''' <summary>
+    ''' Without an initializer these ReadOnly fields stay Nothing unless set during module
+    ''' initialization.
+    ''' </summary>
+    Public ReadOnly DownloadPkg As String
+    Public ReadOnly DataFolder As String = AppFolder & "Data\"
+    Public ReadOnly BackupFolder As String
+    Public ReadOnly ScreenSnapFolder As String
+    Public ReadOnly iPhoneIconsFolder As String
+    Public ReadOnly DefaultDownloadSavePath As String
+
+    Public ReadOnly PcSuiteFolder As String
+
+    Public ReadOnly TempFolder As String = AppFolder & "Temp\"
+    Public ReadOnly UpdaterApp As String = AppFolder & "Update.exe"
+
+    ''' <summary>
+    ''' Spells out "Mobile\" instead of using MobileFolder, so both must change together.
+    ''' </summary>
+    Public ReadOnly NewUpdaterApp As String = AppFolder & "Mobile\NewUpdater.exe"
+
+    Public ReadOnly DllsFolder As String = AppFolder & "Dlls\"
+
+
+    'htmls
+    Public ReadOnly NetworkErrorHtml As String = AppFolder & "Htmls\NetworkError.html"
+    Public ReadOnly DeviceConnectionGuideHtml As String = AppFolder & "Htmls\ConnectionGuide.html"
+    Public ReadOnly UsbConnectionGuideHtml As String = AppFolder & "Htmls\UsbConnectionGuide.html"
+    Public ReadOnly WifiConnectionGuide1Html As String = AppFolder & "Htmls\WifiConnectionGuide1.html"
+    Public ReadOnly WifiConnectionGuide2Html As String = AppFolder & "Htmls\WifiConnectionGuide2.html"
+
+    'ini
+    Public ReadOnly ConfigIniFile As String = AppFolder & "Config.ini"
+End Module

@@ -1,0 +1,8 @@
+Namespace Utility
+''' <summary>
+''' Declares no members.
+''' </summary>
+Public Class LyNumeric
+
+End Class
+End Namespace

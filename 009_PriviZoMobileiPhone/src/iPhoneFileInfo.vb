@@ -1,0 +1,74 @@
+Imports System.IO
+
+''' <summary>
+''' iPhone文件信息（创建时间、修改时间、文件大小等）
+''' </summary>
+''' <remarks></remarks>
+Public Class iPhoneFileInfo
+	Private m_infos As Dictionary(Of String, String)
+	Private m_name As String
+	Private m_path As String
+	Private m_isLinkToDir As Boolean = False
+
+	Private Shared path_separators As Char() = New Char() {IO.Path.DirectorySeparatorChar, IO.Path.AltDirectorySeparatorChar}
+
+	''' <summary>
+	''' If GetFileName throws, for example on characters Windows paths forbid, the error is
+	''' swallowed. m_name and m_infos then stay Nothing, and a later AddInfo throws
+	''' NullReferenceException.
+	''' </summary>
+	Public Sub New(ByVal path As String)
+		Try
+			Me.m_path = path
+			' On Windows GetFileName splits on both '/' and '\', so "/DCIM/a.jpg" gives "a.jpg".
+			Me.m_name = IO.Path.GetFileName(path)
+			Me.m_infos = New Dictionary(Of String, String)
+		Catch
+
+		End Try
+
+	End Sub
+
+	''' <summary>
+	''' Dictionary.Add throws ArgumentException when the same name is added twice.
+	''' </summary>
+	Friend Sub AddInfo(ByVal strName As String, ByVal strValue As String)
+		m_infos.Add(strName, strValue)
+	End Sub
+
+
+	Public ReadOnly Property Size As Long
+
+
+	Public ReadOnly Property ModifyTime As DateTime
+
+	Public ReadOnly Property CreateTime As DateTime
+
+	Public ReadOnly Property Format As String
+
+	Public ReadOnly Property IsDirectory As Boolean
+
+	Public ReadOnly Property IsLink As Boolean
+
+	Public ReadOnly Property LinkTargetAbsolutePath As String
+
+	Public ReadOnly Property LinkTarget As String
+
+	Public ReadOnly Property Path As String
+		Get
+			Return m_path
+		End Get
+	End Property
+
+	Public ReadOnly Property Name As String
+		Get
+			Return m_name
+		End Get
+	End Property
+
+	Friend WriteOnly Property IsLinkToDir As Boolean
+		Set(ByVal value As Boolean)
+			m_isLinkToDir = value
+		End Set
+	End Property
+End Class
