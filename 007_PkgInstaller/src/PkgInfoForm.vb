@@ -31,6 +31,28 @@ Public Class PkgInfoForm
         AddHandler Me.Load, AddressOf PkgInfoForm_Load
     End Sub
 
+    Private Sub PkgInfoForm_Load(ByVal sender As Object, ByVal e As EventArgs)
+        If m_pxlfile = "" AndAlso My.Application.CommandLineArgs.Count > 1 Then
+            m_pxlfile = My.Application.CommandLineArgs(1)
+        End If
+        If Not IO.File.Exists(m_pxlfile) Then
+            lbl_Info.Text = "Package not found: " & m_pxlfile
+            btn_Install.Enabled = False
+            Return
+        End If
+        lbl_Info.Text = ReadSoftInfo(m_pxlfile).ToString()
+    End Sub
+
+    ''' <summary>
+    ''' Hands the package to InstallForm; this form closes, and so ends the program, with it.
+    ''' </summary>
+    Private Sub btn_Install_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btn_Install.Click
+        Dim frmInstall As New InstallForm(m_pxlfile)
+        AddHandler frmInstall.FormClosed, Sub() Me.Close()
+        Me.Hide()
+        frmInstall.Show()
+    End Sub
+
     Private Sub btn_OK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
         Me.Close()
     End Sub

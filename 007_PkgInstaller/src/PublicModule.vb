@@ -1,5 +1,11 @@
+Imports PriviZo.Mobile.iPhone
+
 Module PublicModule
     Public g_OutputPath As String
+    ''' <summary>
+    ''' The connected phone: InstallForm resets it and connects when it installs a package.
+    ''' </summary>
+    Public ndMobile As iPhoneInterface
 
     <STAThread()> _
     Public Sub Main()

@@ -24,4 +24,14 @@ Partial Public Class RepoDB
             Return defaultValue
         End Try
     End Function
+
+    ''' <summary>
+    ''' Closes the connection to the repository database.
+    ''' </summary>
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If debConnection IsNot Nothing Then
+            debConnection.Close()
+            debConnection = Nothing
+        End If
+    End Sub
 End Class

@@ -96,4 +96,12 @@ Class ndSoftInfo
         End Set
     End Property
     Public Property DebDepended()
+
+    ''' <summary>
+    ''' The information as the forms show it, one field a line.
+    ''' </summary>
+    Public Overrides Function ToString() As String
+        Return "Name: " & m_name & vbCrLf & "Version: " & m_version & vbCrLf & "Identifier: " & m_identifier & vbCrLf &
+            "Size: " & m_size & vbCrLf & "Type: " & m_softType.ToString() & vbCrLf & "Description: " & m_description
+    End Function
 End Class
