@@ -240,4 +240,29 @@ Public Class CFConverter
 	<DllImport("CoreFoundation.dll", CallingConvention:=CallingConvention.Cdecl, SetLastError:=True)> _
 	Public Shared Function CFNumberGetValue(ByVal cfNum As IntPtr, ByVal size As Integer, <MarshalAs(UnmanagedType.LPArray)> ByVal ret As Byte()) As Byte
 	End Function
+
+	''' <summary>
+	''' kCFStringEncodingUTF16LE: the code units of a .NET string, so a CFString's length in
+	''' characters gives its length in bytes.
+	''' </summary>
+	Private Const kCFStringEncodingUTF16LE As UInteger = &H14000100UI
+
+	''' <summary>
+	''' A new CFString holding value, made from a CFData of its UTF-16 bytes.
+	''' </summary>
+	Friend Shared Function StringToCFString(ByVal value As String) As IntPtr
+		Dim buf As Byte() = System.Text.Encoding.Unicode.GetBytes(value)
+		Return CFStringCreateFromExternalRepresentation(IntPtr.Zero, CFDataCreate(IntPtr.Zero, buf, buf.Length), kCFStringEncodingUTF16LE)
+	End Function
+
+	''' <summary>
+	''' The text of a CFString, or Nothing for a null reference.
+	''' </summary>
+	Friend Shared Function CFStringToString(ByVal cfString As IntPtr) As String
+		If cfString = IntPtr.Zero Then Return Nothing
+		Dim len As Integer = CFStringGetLength(cfString)
+		Dim buf(len * 2 - 1) As Byte
+		CFStringGetBytes(cfString, New CFRange(0, len), kCFStringEncodingUTF16LE, 0, 0, buf, buf.Length, IntPtr.Zero)
+		Return System.Text.Encoding.Unicode.GetString(buf)
+	End Function
 End Class

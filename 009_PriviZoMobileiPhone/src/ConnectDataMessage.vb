@@ -65,7 +65,7 @@ End Class
 ''' Raised before a delete. Cancel starts from the constructor's cancel argument and can only be
 ''' written afterwards.
 ''' </summary>
-Public Class iPhoneDirectoryOrFileDeletingEventArgs
+Partial Public Class iPhoneDirectoryOrFileDeletingEventArgs
     Inherits System.EventArgs
 
     Private m_filename As String
@@ -79,6 +79,10 @@ Public Class iPhoneDirectoryOrFileDeletingEventArgs
     End Sub
 
     Public ReadOnly Property FileName() As Object
+        Get
+            Return m_filename
+        End Get
+    End Property
 
     ''' <summary>
     ''' This is declared without a type, so it returns Object holding the file name string as
@@ -92,6 +96,10 @@ Public Class iPhoneDirectoryOrFileDeletingEventArgs
     End Property
 
     Public ReadOnly Property IsDir() As Object
+        Get
+            Return m_isDir
+        End Get
+    End Property
 
     Public WriteOnly Property Cancel()
         Set(value)
@@ -101,7 +109,7 @@ Public Class iPhoneDirectoryOrFileDeletingEventArgs
 
 End Class
 
-Public Class iPhoneDirectoryOrFileDeletedEventArgs
+Partial Public Class iPhoneDirectoryOrFileDeletedEventArgs
     Inherits System.EventArgs
 
     Private m_filename As String
@@ -120,6 +128,10 @@ Public Class iPhoneDirectoryOrFileDeletedEventArgs
     End Sub
 
     Public ReadOnly Property FileName() As Object
+        Get
+            Return m_filename
+        End Get
+    End Property
 
     Public ReadOnly Property FullPath()
         Get
@@ -132,7 +144,7 @@ Public Class iPhoneDirectoryOrFileDeletedEventArgs
     ''' </summary>
     Public Property IsDir As Boolean
         Get
-
+            Return m_isDir
         End Get
         Friend Set(value As Boolean)
             m_isDir = value
@@ -142,7 +154,7 @@ Public Class iPhoneDirectoryOrFileDeletedEventArgs
 
     Public Property Success As Boolean
         Get
-
+            Return m_success
         End Get
         Friend Set(value As Boolean)
             m_success = value
@@ -151,7 +163,7 @@ Public Class iPhoneDirectoryOrFileDeletedEventArgs
 
     Public Property err As Exception
         Get
-
+            Return m_err
         End Get
         Friend Set(value As Exception)
             m_err = value

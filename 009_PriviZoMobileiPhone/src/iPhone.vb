@@ -137,6 +137,7 @@ Partial Friend Class iPhone
 
 #Region "安装"
 	Friend Sub Copy(ByVal sourceName As String, ByVal destName As String)
+		WriteAllBytes(destName, File.ReadAllBytes(sourceName))
 	End Sub
 
 	''' <summary>

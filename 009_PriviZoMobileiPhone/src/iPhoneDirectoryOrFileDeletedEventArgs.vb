@@ -2,7 +2,7 @@
 ''' 文件夹或文件已被删除
 ''' </summary>
 ''' <remarks></remarks>
-Friend Class iPhoneDirectoryOrFileDeletedEventArgs
+Partial Public Class iPhoneDirectoryOrFileDeletedEventArgs
 	Inherits EventArgs
 
 	''' <summary>

@@ -2,7 +2,7 @@
 ''' 即将删除文件夹或者文件
 ''' </summary>
 ''' <remarks></remarks>
-Friend Class iPhoneDirectoryOrFileDeletingEventArgs
+Partial Public Class iPhoneDirectoryOrFileDeletingEventArgs
 	Inherits EventArgs
 
 	''' <summary>

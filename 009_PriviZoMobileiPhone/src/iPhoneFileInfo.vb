@@ -32,12 +32,22 @@ Public Class iPhoneFileInfo
 	''' <summary>
 	''' Dictionary.Add throws ArgumentException when the same name is added twice.
 	''' </summary>
+	Private Function GetInfo(ByVal strName As String) As String
+		Dim strValue As String = Nothing
+		m_infos.TryGetValue(strName, strValue)
+		Return strValue
+	End Function
+
 	Friend Sub AddInfo(ByVal strName As String, ByVal strValue As String)
 		m_infos.Add(strName, strValue)
 	End Sub
 
 
 	Public ReadOnly Property Size As Long
+		Get
+			Return CLng(Val(GetInfo("st_size")))
+		End Get
+	End Property
 
 
 	Public ReadOnly Property ModifyTime As DateTime
@@ -47,6 +57,10 @@ Public Class iPhoneFileInfo
 	Public ReadOnly Property Format As String
 
 	Public ReadOnly Property IsDirectory As Boolean
+		Get
+			Return GetInfo("st_ifmt") = "S_IFDIR"
+		End Get
+	End Property
 
 	Public ReadOnly Property IsLink As Boolean
 

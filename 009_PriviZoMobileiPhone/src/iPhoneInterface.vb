@@ -143,7 +143,7 @@ Partial Public Class iPhoneInterface
     Public ReadOnly Property MapDeviceTypeToWebPsys() As String
 
     Public Function GetPlist(path As String) As String
-
+        If m_iPhone IsNot Nothing AndAlso m_iPhone.Exists(path) Then Return Text.Encoding.UTF8.GetString(m_iPhone.ReadAllBytes(path))
         Return ""
     End Function
 

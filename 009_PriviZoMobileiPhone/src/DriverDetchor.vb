@@ -1,0 +1,15 @@
+''' <summary>
+''' The driver detector's types that iPhone names: the message window, the detected driver and its kind.
+''' </summary>
+Namespace Global.DriverDetchor
+	Friend Class MSG_X
+	End Class
+
+	Friend Class DriverInfo
+		Public DriverType As DriverType
+	End Class
+
+	Friend Enum DriverType
+		Unknown
+	End Enum
+End Namespace
