@@ -134,6 +134,61 @@ Public Class PkgInstallerTests
         Assert.StartsWith("Name: plain" & vbCrLf & "Version: " & vbCrLf, PackageReader.ReadSoftInfo(other).ToString())
     End Sub
 
+    ''' <summary>
+    ''' A stand-in phone folder (stubs/mobiledevice): PHONE_ROOT names it, device.values gives its values.
+    ''' It stays until the next run, so no phone is unplugged under the subscriptions made here.
+    ''' </summary>
+    Private Function UsePhone(ByVal make As Boolean) As String
+        Dim root As String = Path.Combine(m_dir, "phone")
+        If make Then
+            root = Path.Combine(Path.GetTempPath(), "PkgInstallerTests_phone")
+            If Directory.Exists(root) Then Directory.Delete(root, True)
+            Directory.CreateDirectory(root)
+            IO.File.WriteAllText(Path.Combine(root, "device.values"), "SerialNumber=PKG1" & vbLf & "ProductVersion=3.1.2" & vbLf & "DeviceName=Test phone" & vbLf)
+        End If
+        Environment.SetEnvironmentVariable("PHONE_ROOT", root)
+        Return root
+    End Function
+
+    Private Shared Function Install(ByVal pkgFile As String, Optional ByVal daemonWrites As String = Nothing) As InstallForm
+        Dim frmInstall As New InstallForm(pkgFile)
+        frmInstall.Show()
+        frmInstall.btnYes.PerformClick()
+        If daemonWrites IsNot Nothing Then IO.File.WriteAllText(daemonWrites, "")
+        Pump(Function() Not frmInstall.Timer1.Enabled)
+        Return frmInstall
+    End Function
+
+    <Fact>
+    Public Sub Install_PutsPackageAndPickupOnPhone_ReportsTakenAndFailed()
+        Dim root As String = UsePhone(True)
+        Dim log As String = Path.Combine(root, "daemon.log")
+        ' A .pxl goes to ndapp.pxl; the daemon takes the pickup that names it.
+        Assert.Equal("Installed.", Install(MakePxl("demo.pxl")).lbl_Status.Text)
+        Assert.Equal(IO.File.ReadAllBytes(Path.Combine(m_dir, "demo.pxl")), IO.File.ReadAllBytes(root & "/private/var/root/Media/PXL/Dropoff/ndapp.pxl"))
+        Assert.Contains("/private/var/root/Media/PXL/Dropoff/PxlPickup", IO.File.ReadAllText(log))
+        Assert.Contains("/private/var/root/Media/PXL/Dropoff/ndapp.pxl", IO.File.ReadAllText(log))
+        ' A .deb goes to ndapp.deb; a failure marker left from before is not this install's.
+        Dim failed As String = root & "/private/var/root/Media/ndDaemon/deb/debpickup.f"
+        Directory.CreateDirectory(Path.GetDirectoryName(failed))
+        IO.File.WriteAllText(failed, "")
+        Dim deb As String = MakeDeb("tweak.deb")
+        Assert.Equal("Installed.", Install(deb).lbl_Status.Text)
+        Assert.True(IO.File.Exists(root & "/private/var/root/Media/ndDaemon/deb/ndapp.deb"))
+        Assert.Contains("/private/var/root/Media/ndDaemon/deb/debpickup", IO.File.ReadAllText(log))
+        ' The daemon writes the failure marker.
+        Assert.Equal("The phone could not install the package.", Install(deb, failed).lbl_Status.Text)
+    End Sub
+
+    <Fact>
+    Public Sub Install_WithoutPhone_InstallsNothing()
+        Dim root As String = UsePhone(False)
+        Dim frmInstall As InstallForm = Install(MakePxl("demo.pxl"))
+        Assert.StartsWith("No phone is connected", frmInstall.lbl_Status.Text)
+        Assert.True(frmInstall.btnYes.Enabled)
+        Assert.False(Directory.Exists(root))
+    End Sub
+
     <Fact>
     Public Sub DownloadLink_IsDownloadedAndHandedToInstall_BadLinkReported()
         Dim pxl() As Byte = IO.File.ReadAllBytes(MakePxl("served.pxl"))
