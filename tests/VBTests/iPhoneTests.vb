@@ -74,6 +74,8 @@ Public Class iPhoneTests
         Assert.True(phone.DownFromPhone("/News/Site/Channel/a.html", back))
         Assert.Equal("<plist>news</plist>", File.ReadAllText(back))
         Assert.False(phone.DownFromPhone("/News/missing.html", back))
+        Assert.True(phone.DeleteFile("/News/Site/Channel/a.html"))
+        Assert.False(phone.Exists("/News/Site/Channel/a.html"))
     End Sub
 
     <Fact>
