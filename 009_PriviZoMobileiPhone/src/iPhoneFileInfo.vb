@@ -29,15 +29,15 @@ Public Class iPhoneFileInfo
 
 	End Sub
 
-	''' <summary>
-	''' Dictionary.Add throws ArgumentException when the same name is added twice.
-	''' </summary>
 	Private Function GetInfo(ByVal strName As String) As String
 		Dim strValue As String = Nothing
 		m_infos.TryGetValue(strName, strValue)
 		Return strValue
 	End Function
 
+	''' <summary>
+	''' Dictionary.Add throws ArgumentException when the same name is added twice.
+	''' </summary>
 	Friend Sub AddInfo(ByVal strName As String, ByVal strValue As String)
 		m_infos.Add(strName, strValue)
 	End Sub
