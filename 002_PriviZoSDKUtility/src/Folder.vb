@@ -41,4 +41,24 @@ Public Module Folder
 
     'ini
     Public ReadOnly ConfigIniFile As String = AppFolder & "Config.ini"
+
+    ''' <summary>
+    ''' The program's folder, ending with a backslash.
+    ''' </summary>
+    Public ReadOnly Property AppPath() As String
+        Get
+            Return Application.StartupPath.TrimEnd("\"c, "/"c) & "\"
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Creates the folders named above that are missing.
+    ''' </summary>
+    Public Sub CheckFolder()
+        For Each f As String In New String() {AppFolder, MobileFolder, DownloadPkg, DataFolder, BackupFolder, ScreenSnapFolder, iPhoneIconsFolder, DefaultDownloadSavePath, PcSuiteFolder, TempFolder, DllsFolder}
+            If f IsNot Nothing AndAlso Not IO.Directory.Exists(f) Then
+                IO.Directory.CreateDirectory(f)
+            End If
+        Next
+    End Sub
 End Module

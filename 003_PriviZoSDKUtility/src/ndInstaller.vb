@@ -71,6 +71,11 @@ Public Class ndInstaller
     End Enum
 End Class
 
+''' <summary>
+''' The installer's progress callback: e carries the text and the step out of the total.
+''' </summary>
+Public Delegate Sub InstallPxlCallBack(ByVal sender As Object, ByVal e As InstallEventArgs)
+
 Public Class InstallEventArgs
     ''' <summary>
     ''' ShowText has no setter, so the text is fixed at construction.

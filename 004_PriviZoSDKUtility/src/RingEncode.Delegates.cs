@@ -1,0 +1,9 @@
+namespace PriviZo.SDK.Utility
+{
+    /// <summary>
+    /// The types of RingEncode's encodeFinish and decodeFinish events.
+    /// </summary>
+    public delegate void EncodeFinished();
+
+    public delegate void DecodeFinished();
+}
