@@ -5,9 +5,15 @@ Imports System.Runtime.InteropServices
 ''' case-insensitive, the file is created on the first write).
 ''' </summary>
 Public Module IniClass
-    Private Declare Ansi Function GetPrivateProfileStringA Lib "kernel32" (ByVal lpApplicationName As String, ByVal lpKeyName As String, ByVal lpDefault As String, ByVal lpReturnedString As IntPtr, ByVal nSize As Integer, ByVal lpFileName As String) As Integer
-    Private Declare Ansi Function WritePrivateProfileStringA Lib "kernel32" (ByVal lpApplicationName As String, ByVal lpKeyName As String, ByVal lpString As String, ByVal lpFileName As String) As Integer
-    Private Declare Ansi Function WritePrivateProfileSectionA Lib "kernel32" (ByVal lpAppName As String, ByVal lpString As String, ByVal lpFileName As String) As Integer
+    <DllImport("kernel32")>
+    Private Function GetPrivateProfileStringA(ByVal lpApplicationName As String, ByVal lpKeyName As String, ByVal lpDefault As String, ByVal lpReturnedString As IntPtr, ByVal nSize As Integer, ByVal lpFileName As String) As Integer
+    End Function
+    <DllImport("kernel32")>
+    Private Function WritePrivateProfileStringA(ByVal lpApplicationName As String, ByVal lpKeyName As String, ByVal lpString As String, ByVal lpFileName As String) As Integer
+    End Function
+    <DllImport("kernel32")>
+    Private Function WritePrivateProfileSectionA(ByVal lpAppName As String, ByVal lpString As Byte(), ByVal lpFileName As String) As Integer
+    End Function
 
     ''' <summary>
     ''' Calls GetPrivateProfileStringA into a buffer of size bytes and returns what it copied;
@@ -46,7 +52,8 @@ Public Module IniClass
     ''' </summary>
     Public Sub SetIniSectionAllKey(ByVal sSection As String, ByVal sAllKey As String, ByVal sIniFileName As String)
         If Not sAllKey.EndsWith(vbNullChar) Then sAllKey &= vbNullChar
-        WritePrivateProfileSectionA(sSection, sAllKey, sIniFileName)
+        ' Passed as bytes, ended by a second NUL: a String would be cut at its first NUL by Mono's marshalling.
+        WritePrivateProfileSectionA(sSection, System.Text.Encoding.Default.GetBytes(sAllKey & vbNullChar), sIniFileName)
     End Sub
 
     Public Function GetIniAllSection(ByVal sIniFileName As String) As String()
