@@ -146,7 +146,7 @@ namespace P2PDownload {
 
             for (int i = 0; i < tcpCount; i++) {
                 // Adding 4 skips the leading dwNumEntries field to reach row i.
-                IntPtr p = new IntPtr(bufferPtr.ToInt32() + 4 + i * structSize);
+                IntPtr p = new IntPtr(bufferPtr.ToInt64() + 4 + i * structSize);
                 MIB_TCPROW Row;
                 Row = new MIB_TCPROW();
 
@@ -181,7 +181,7 @@ namespace P2PDownload {
                 int tcpCount = (int)Math.Ceiling((double)(bufferSize - sizeof(Int32)) / (double)structSize);
                 if (GetTcpTable(bufferPtr, ref bufferSize, false) != 0) return false;
                 for (int i = 0; i < tcpCount; i++) {
-                    IntPtr p = new IntPtr((int)bufferPtr + 4 + i * structSize);
+                    IntPtr p = new IntPtr((long)bufferPtr + 4 + i * structSize);
                     MIB_TCPROW row = new MIB_TCPROW();
                     row = (MIB_TCPROW)Marshal.PtrToStructure(p, typeof(MIB_TCPROW));
                     row.dwLocalPort = ntohs((ushort)row.dwLocalPort);
