@@ -31,6 +31,8 @@ static int listen_fd = -1; /* -1 until NdP2PInit */
 static task *tasks;
 static seed *seeds;
 
+/* Listens on the client port as the P2P client would; the server (the vendor's P2P tracker) and
+ * the seed folder belong to the P2P network, which is not here. */
 int NdP2PInit(const char *sServerUrl, int port, const char *szCfgPath) {
     struct sockaddr_in addr = { 0 };
     int fd, one = 1, ret = 1;
