@@ -3,8 +3,14 @@ NUGET := $(shell dotnet nuget locals global-packages -l | sed 's/^global-package
 XUNIT := $(NUGET)xunit.runner.console/2.9.3/tools/net48/xunit.console.exe
 TESTS := tests/CSharpTests/bin/Release/net48/CSharpTests.dll tests/VBTests/bin/Release/net48/VBTests.dll
 
+# Judged by the runner's results file: Mono may exit non-zero while shutting down after all tests ran.
 test: build
-	MONO_IOMAP=all TEMP=$${TEMP:-/tmp} xvfb-run -a mono $(XUNIT) $(TESTS) -noappdomain -parallel none
+	rm -f tests/results.xml
+	MONO_IOMAP=all TEMP=$${TEMP:-/tmp} xvfb-run -a mono $(XUNIT) $(TESTS) -noappdomain -parallel none -xml tests/results.xml || true
+	@test -f tests/results.xml || { echo "no test results"; exit 1; }
+	@grep -o '<assembly [^>]*' tests/results.xml | awk -F'"' '{ for (i = 1; i < NF; i += 2) { \
+	  if ($$i ~ / passed=$$/) p += $$(i+1); if ($$i ~ / (failed|errors)=$$/) f += $$(i+1) } } \
+	  END { printf "%d passed, %d failed\n", p, f; exit (f > 0 || p == 0) }'
 
 build: native
 	dotnet build Suite.sln -c Release
