@@ -93,7 +93,14 @@ Partial Public Class ndProgressBar
     <DefaultValue(0), Category("ProgressBar"), _
     Description("状态信息.")> _
     Public Property StateText() As String
-
+        Get
+            Return mStateText
+        End Get
+        Set(ByVal value As String)
+            mStateText = value
+            Invalidate()
+        End Set
+    End Property
 
     ' mStateTextTextAlign (ContentAlignment)
     ''' <summary>
@@ -104,7 +111,14 @@ Partial Public Class ndProgressBar
     <Description("状态信息文本对齐方式"), Category("ProgressBar"), _
      DefaultValue(GetType(ContentAlignment), "ContentAlignment.MiddleCenter")> _
     Public Property StateTextTextAlign() As ContentAlignment
-  
+        Get
+            Return mStateTextTextAlign
+        End Get
+        Set(ByVal value As ContentAlignment)
+            mStateTextTextAlign = value
+            Invalidate()
+        End Set
+    End Property
     ' mAutoProgressText (Boolean)
     ''' <summary>
     ''' <para>Gets or sets a value that indicates whether
@@ -118,7 +132,15 @@ Partial Public Class ndProgressBar
     <Description("是否自动显示当前进度百分比")> _
     <Category("ProgressBar")> _
     <Browsable(True)> _
-    Public Property AutoProgressText() As Boolean 
+    Public Property AutoProgressText() As Boolean
+        Get
+            Return mAutoProgressText
+        End Get
+        Set(ByVal value As Boolean)
+            mAutoProgressText = value
+            Invalidate()
+        End Set
+    End Property
 
     ''' <summary>
     ''' <para>Gets or sets a value that indicates whether
@@ -132,7 +154,15 @@ Partial Public Class ndProgressBar
     <Browsable(True)> _
     <Category("ProgressBar")> _
     <Description("显示的文字是否显示在进度中间，而不是整个进度条中间")> _
-    Public Property AutoProgressCenter() As Boolean 
+    Public Property AutoProgressCenter() As Boolean
+        Get
+            Return mAutoProgressCenter
+        End Get
+        Set(ByVal value As Boolean)
+            mAutoProgressCenter = value
+            Invalidate()
+        End Set
+    End Property
 
     ''' <summary>
     ''' <para>Sets the color for the progress bar.</para>
@@ -146,7 +176,14 @@ Partial Public Class ndProgressBar
     <DefaultValue(GetType(Color), "0, 211, 40")> _
     <Category("ProgressBar")> _
     Public Property ProgressColor() As Color
-     
+        Get
+            Return mProgressColor
+        End Get
+        Set(ByVal value As Color)
+            mProgressColor = value
+            Invalidate()
+        End Set
+    End Property
     ''' <summary>
     ''' <para>Sets the color for the progress bar highlights.</para>
     ''' </summary>
@@ -155,7 +192,14 @@ Partial Public Class ndProgressBar
     <Category("ProgressBar")> _
     <Description("The color of the highlights.")> _
     Public Property HighlightColor() As Color
-  
+        Get
+            Return mHighlightColor
+        End Get
+        Set(ByVal value As Color)
+            mHighlightColor = value
+            Invalidate()
+        End Set
+    End Property
 
     ''' <summary>
     ''' <para >Sets the background color of the progress bar.</para>
@@ -165,7 +209,14 @@ Partial Public Class ndProgressBar
     <Category("ProgressBar")> _
     <DefaultValue(GetType(Color), "201,201,201")> _
     Public Property BackgroundColor() As Color
-    
+        Get
+            Return mBackgroundColor
+        End Get
+        Set(ByVal value As Color)
+            mBackgroundColor = value
+            Invalidate()
+        End Set
+    End Property
     ''' <summary>
     ''' <para >Occurs when the value of the progress bar changes.</para>
     ''' </summary>
@@ -178,6 +229,56 @@ Partial Public Class ndProgressBar
     Public Delegate Sub MinChangedHandler(NewMin As Long)
     Public Event MaxChanged As MaxChangedHandler
     Public Delegate Sub MaxChangedHandler(NewMax As Long)
+
+    ''' <summary>
+    ''' Changes Value, raising ValueChanged and repainting when it differs.
+    ''' </summary>
+    Public Sub SetValue(ByVal NewValue As Long)
+        If NewValue = mValue Then Return
+        mValue = NewValue
+        RaiseEvent ValueChanged(NewValue)
+        Invalidate()
+    End Sub
+
+    Public Sub SetMinimum(ByVal NewMin As Long)
+        If NewMin = mMinValue Then Return
+        mMinValue = NewMin
+        RaiseEvent MinChanged(NewMin)
+        Invalidate()
+    End Sub
+
+    Public Sub SetMaximum(ByVal NewMax As Long)
+        If NewMax = mMaxValue Then Return
+        mMaxValue = NewMax
+        RaiseEvent MaxChanged(NewMax)
+        Invalidate()
+    End Sub
+
+    ''' <summary>
+    ''' BackgroundColor, then the filled part in ProgressColor with a HighlightColor sheen on its
+    ''' upper half, the percentage (on the filled part when AutoProgressCenter) and StateText.
+    ''' </summary>
+    Protected Overrides Sub OnPaint(ByVal e As PaintEventArgs)
+        Dim g As Graphics = e.Graphics
+        Dim r As Rectangle = ClientRectangle
+        ' The fraction filled: Value between Minimum and Maximum, kept within 0 to 1.
+        Dim fraction As Double = 0
+        If mMaxValue > mMinValue Then fraction = Math.Max(0, Math.Min(1, (mValue - mMinValue) / CDbl(mMaxValue - mMinValue)))
+        Dim filled As New Rectangle(0, 0, CInt(r.Width * fraction), r.Height)
+        Using b As New SolidBrush(mBackgroundColor)
+            g.FillRectangle(b, r)
+        End Using
+        If filled.Width > 0 Then
+            Using b As New SolidBrush(mProgressColor), h As New SolidBrush(Color.FromArgb(90, mHighlightColor))
+                g.FillRectangle(b, filled)
+                g.FillRectangle(h, filled.X, filled.Y, filled.Width, filled.Height \ 2)
+            End Using
+        End If
+        If mAutoProgressText Then
+            DrawText(g, CInt(fraction * 100) & "%", Font, ForeColor, If(mAutoProgressCenter AndAlso filled.Width > 0, filled, r), ContentAlignment.MiddleCenter)
+        End If
+        DrawText(g, mStateText, Font, ForeColor, r, mStateTextTextAlign)
+    End Sub
 
     ''' <summary>
     ''' Runs once for this class, before the first instance is created.

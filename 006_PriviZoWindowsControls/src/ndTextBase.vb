@@ -105,9 +105,16 @@ Public Class ndTextBase
 
     ' Every size below derives from the height, so a zero-height control is left untouched.
     If Me.Size.Height > 0 Then
-      ' Only m_Button1 is sized here. Every slot below is measured, stepped and centred with
-      ' m_Button1's size, so the other buttons must be the same size.
+      ' Every slot below is measured, stepped and centred with m_Button1's size, so the other
+      ' buttons take the same size.
       m_Button1.Size = New Drawing.Size(CInt(Me.Size.Height * 0.8), CInt(Me.Size.Height * 0.8))
+      m_Button2.Size = m_Button1.Size
+      m_Button3.Size = m_Button1.Size
+      m_ButtonMore.Size = m_Button1.Size
+      m_Button1.Visible = Me.ndButton1
+      m_Button2.Visible = Me.ndButton2
+      m_Button3.Visible = Me.ndButton3
+      m_ButtonMore.Visible = Me.ndButtonMore
 
       If Me.ndButton1 = True Then
         WidthB += m_Button1.Size.Width
@@ -226,12 +233,33 @@ Public Class ndTextBase
 
   <Category("PriviZo 属性"), Description("自订按钮一的图片。")>
   Public Property ndButtonImg1() As Image
+    Get
+      Return m_ndButtonImg1
+    End Get
+    Set(ByVal Value As Image)
+      m_ndButtonImg1 = Value
+    End Set
+  End Property
 
   <Description("自订按钮二的图片。"), Category("PriviZo 属性")>
   Public Property ndButtonImg2() As Image
+    Get
+      Return m_ndButtonImg2
+    End Get
+    Set(ByVal Value As Image)
+      m_ndButtonImg2 = Value
+    End Set
+  End Property
 
   <Category("PriviZo 属性"), Description("自订按钮三的图片。")>
   Public Property ndButtonImg3() As Image
+    Get
+      Return m_ndButtonImg3
+    End Get
+    Set(ByVal Value As Image)
+      m_ndButtonImg3 = Value
+    End Set
+  End Property
 
   Private m_ndButtonMore As Boolean = False
   <DefaultValue(False), Category("PriviZo 属性"), Description("当内容大於可显示范围时，是否显示<更多内容>按钮，预设为不显示。")>
@@ -274,6 +302,14 @@ Public Class ndTextBase
   Private m_ndBorderStyle As ndBorderStyle = ndBorderStyle.FixedSingle
   <Category("Appearance"), DefaultValue(ndBorderStyle.Fixed3D)>
   Public Property BorderStyle() As ndBorderStyle
+    Get
+      Return m_ndBorderStyle
+    End Get
+    Set(ByVal Value As ndBorderStyle)
+      m_ndBorderStyle = Value
+      Me.Invalidate()
+    End Set
+  End Property
 
 #Region "自定事件"
 
@@ -288,8 +324,16 @@ Public Class ndTextBase
 #End Region
 
   Public Overrides ReadOnly Property Focused() As Boolean
+    Get
+      Return m_TextBox.Focused
+    End Get
+  End Property
 
   Public ReadOnly Property TextBoxHandle() As IntPtr
+    Get
+      Return m_TextBox.Handle
+    End Get
+  End Property
 
   Public Sub Clear()
     m_TextBox.Clear()
@@ -300,9 +344,20 @@ Public Class ndTextBase
   End Sub
 
   Public ReadOnly Property Lines() As String()
+    Get
+      Return m_TextBox.Lines
+    End Get
+  End Property
 
   <Category("Behavior"), DefaultValue(False), Description("控制编辑控制项的文字是否可以扩展成ㄧ行以上。")>
   Public Property Multiline() As Boolean
+    Get
+      Return m_TextBox.Multiline
+    End Get
+    Set(ByVal Value As Boolean)
+      m_TextBox.Multiline = Value
+    End Set
+  End Property
 
   <Category("Behavior"), DefaultValue(CChar(ChrW(0)))>
   Public WriteOnly Property PasswordChar() As Char
@@ -383,6 +438,10 @@ Public Class ndTextBase
 
   <Browsable(False)>
   Public ReadOnly Property TextLength() As Integer
+    Get
+      Return m_TextBox.TextLength
+    End Get
+  End Property
 
   Public Sub ScrollToCaret()
     m_TextBox.ScrollToCaret()
@@ -402,4 +461,100 @@ Public Class ndTextBase
   Public Sub Undo()
     m_TextBox.Undo()
   End Sub
+
+#Region "事件处理"
+
+  Private Sub ndTextBase_GotFocus(ByVal sender As Object, ByVal e As EventArgs)
+    m_TextBox.Focus()
+  End Sub
+
+  Private Sub m_TextBox_Validating(ByVal sender As Object, ByVal e As CancelEventArgs)
+    RaiseEvent Validating(Me, e)
+  End Sub
+
+  Private Sub m_TextBox_Validated(ByVal sender As Object, ByVal e As EventArgs)
+    RaiseEvent Validated(Me, e)
+  End Sub
+
+  Private Sub ndTextBase_VisibleChanged(ByVal sender As Object, ByVal e As EventArgs)
+    RaiseEvent VisibleChanged(Me, e)
+  End Sub
+
+  Private Sub m_TextBox_GotFocus(ByVal sender As Object, ByVal e As EventArgs) Handles m_TextBox.GotFocus
+    RaiseEvent GotFocus(Me, e)
+  End Sub
+
+  Private Sub m_TextBox_LostFocus(ByVal sender As Object, ByVal e As EventArgs) Handles m_TextBox.LostFocus
+    RaiseEvent LostFocus(Me, e)
+  End Sub
+
+  Private Sub m_TextBox_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs) Handles m_TextBox.KeyDown
+    RaiseEvent KeyDown(Me, e)
+  End Sub
+
+  Private Sub m_TextBox_KeyPress(ByVal sender As Object, ByVal e As KeyPressEventArgs) Handles m_TextBox.KeyPress
+    RaiseEvent KeyPress(Me, e)
+  End Sub
+
+  Private Sub m_TextBox_KeyUp(ByVal sender As Object, ByVal e As KeyEventArgs) Handles m_TextBox.KeyUp
+    RaiseEvent KeyUp(Me, e)
+  End Sub
+
+  Private Sub m_TextBox_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs) Handles m_TextBox.MouseDown
+    RaiseEvent MouseDown(Me, e)
+  End Sub
+
+  Private Sub m_TextBox_TextChanged(ByVal sender As Object, ByVal e As EventArgs) Handles m_TextBox.TextChanged
+    RaiseEvent TextChanged(Me, e)
+  End Sub
+
+  Private Sub m_TextBox_DoubleClick(ByVal sender As Object, ByVal e As EventArgs) Handles m_TextBox.DoubleClick
+    RaiseEvent DoubleClick(Me, e)
+  End Sub
+
+  ''' <summary>
+  ''' Side buttons: ndClickButton names the one clicked ("button1".."button3"), and so do the flags.
+  ''' </summary>
+  Private Sub m_Button_Click(ByVal sender As Object, ByVal e As EventArgs) Handles m_Button1.Click, m_Button2.Click, m_Button3.Click
+    m_ndClickButton = CType(sender, Control).Name.Substring(2).ToLower()
+    RaiseEvent ndButtonClick(Me, sender Is m_Button1, sender Is m_Button2, sender Is m_Button3, e)
+  End Sub
+
+  Private Sub m_ButtonMore_Click(ByVal sender As Object, ByVal e As EventArgs) Handles m_ButtonMore.Click
+    RaiseEvent ndButtonMoreClick(Me, e)
+  End Sub
+
+  ''' <summary>
+  ''' Moves the focus for ndTextc and ndTextn: Enter and Down to the next control, Up to the
+  ''' previous one, each only when its bit (Enter = 1, Up = 2, Down = 4) is set in autoTab.
+  ''' </summary>
+  Friend Sub AutoTabKey(ByVal autoTab As Integer, ByVal e As KeyEventArgs)
+    Dim bit As Integer = If(e.KeyCode = Keys.Enter, 1, If(e.KeyCode = Keys.Up, 2, If(e.KeyCode = Keys.Down, 4, 0)))
+    If (autoTab And bit) = 0 OrElse Me.Parent Is Nothing Then Return
+    Me.Parent.SelectNextControl(Me, e.KeyCode <> Keys.Up, True, True, True)
+    e.Handled = True
+  End Sub
+
+  ''' <summary>
+  ''' The border: FixedSingle a frame in ndBRColor1, Fixed3D that frame with a second one inside it
+  ''' in ndBRColor2, FixedLine a line under the text in ndBRColor1.
+  ''' </summary>
+  Protected Overrides Sub OnPaint(ByVal e As PaintEventArgs)
+    MyBase.OnPaint(e)
+    Dim r As New Rectangle(0, 0, Me.Width - 1, Me.Height - 1)
+    Using p1 As New Pen(m_ndBRColor1), p2 As New Pen(m_ndBRColor2)
+      Select Case m_ndBorderStyle
+        Case ndBorderStyle.FixedSingle
+          e.Graphics.DrawRectangle(p1, r)
+        Case ndBorderStyle.Fixed3D
+          e.Graphics.DrawRectangle(p1, r)
+          r.Inflate(-1, -1)
+          e.Graphics.DrawRectangle(p2, r)
+        Case ndBorderStyle.FixedLine
+          e.Graphics.DrawLine(p1, 0, r.Bottom, r.Right, r.Bottom)
+      End Select
+    End Using
+  End Sub
+
+#End Region
 End Class

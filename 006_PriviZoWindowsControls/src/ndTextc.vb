@@ -80,6 +80,39 @@ Partial Public Class ndTextc
     End Property
 
     Public Property ndTextBind As String
+        Get
+            Return Me.m_TextBind
+        End Get
+        Set(ByVal value As String)
+            Me.m_TextBind = value
+            Me.Text = value
+        End Set
+    End Property
+
+    Private Sub ndTextc_GotFocus(ByVal sender As Object, ByVal e As EventArgs)
+        If Me.m_SelMark Then Me.SelectAll()
+    End Sub
+
+    Private Sub ndTextc_LostFocus(ByVal sender As Object, ByVal e As EventArgs)
+        Me.SelectionLength = 0
+    End Sub
+
+    Private Sub ndTextc_TextChanged(ByVal sender As Object, ByVal e As EventArgs)
+        Me.m_TextBind = Me.Text
+    End Sub
+
+    Private Sub ndTextc_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs)
+        Me.AutoTabKey(Me.m_AutoTab, e)
+    End Sub
+
+    ''' <summary>
+    ''' A typed character that would pass ndMaxLength is refused; control keys pass.
+    ''' </summary>
+    Private Sub ndTextc_KeyPress(ByVal sender As Object, ByVal e As KeyPressEventArgs)
+        If Not Char.IsControl(e.KeyChar) AndAlso m_TextBox.TextLength - m_TextBox.SelectionLength >= Me.m_MaxLength Then
+            e.Handled = True
+        End If
+    End Sub
 
     Shared Sub New()
         Startup()

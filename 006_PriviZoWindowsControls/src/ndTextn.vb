@@ -23,7 +23,7 @@ Partial Public Class ndTextn : Inherits ndTextBase
   ''' </summary>
   Private m_TextBind As Object = 0
   Private m_CommaFg As Boolean = False
-  Private m_DecCount As Integer = 0
+  Private m_DecCount As Integer = 2
 
   Enum NotKeyInCodeEnum
     None = 0
@@ -127,6 +127,13 @@ Partial Public Class ndTextn : Inherits ndTextBase
 
   <Description("小数位数。"), Category("PriviZo 属性"), DefaultValue(2)>
   Public Property ndDecimalCount() As Integer
+    Get
+      Return m_DecCount
+    End Get
+    Set(ByVal Value As Integer)
+      m_DecCount = Value
+    End Set
+  End Property
 
   <Category("PriviZo 属性"), Description("取得焦点时是否选取全部内容")>
   Public WriteOnly Property ndSelMark() As Boolean
@@ -161,6 +168,69 @@ Partial Public Class ndTextn : Inherits ndTextBase
   Private Sub nText_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles MyBase.MouseDown
     m_OriginalStart = SelectionStart
   End Sub
+
+  ''' <summary>
+  ''' Lets through digits, one decimal point (none under DotNot) and a leading minus (when
+  ''' ndMinus), up to ndMaxLength characters; control keys always pass.
+  ''' </summary>
+  Private Sub nText_KeyPress(ByVal sender As Object, ByVal e As KeyPressEventArgs)
+    If Char.IsControl(e.KeyChar) Then Return
+    Dim rest As String = m_TextBox.Text.Remove(m_TextBox.SelectionStart, m_TextBox.SelectionLength)
+    Dim ok As Boolean = Char.IsDigit(e.KeyChar)
+    If e.KeyChar = "."c Then ok = m_KeysFunType <> NotKeyInCodeEnum.DotNot AndAlso Not rest.Contains(".")
+    If e.KeyChar = "-"c Then ok = m_Minus AndAlso m_TextBox.SelectionStart = 0 AndAlso Not rest.Contains("-")
+    e.Handled = Not ok OrElse rest.Length >= m_MaxLength
+  End Sub
+
+  Private Sub nText_TextChanged(ByVal sender As Object, ByVal e As EventArgs)
+    m_TextBind = ParseValue()
+  End Sub
+
+  ''' <summary>
+  ''' On entering, the thousands separators go so the number can be edited.
+  ''' </summary>
+  Private Sub nText_GotFocus(ByVal sender As Object, ByVal e As EventArgs)
+    Me.Text = Me.Text.Replace(",", "")
+    If m_SelMark Then Me.SelectAll()
+  End Sub
+
+  ''' <summary>
+  ''' On leaving, the value is rounded by ndRoundMode to ndDecimalCount places (None keeps it as
+  ''' typed in ndTextBind) and shown with that many places, with separators when ndCommaFg and
+  ''' empty for zero unless ndShowZore.
+  ''' </summary>
+  Private Sub nText_LostFocus(ByVal sender As Object, ByVal e As EventArgs)
+    Dim v As Decimal = RoundValue(ParseValue())
+    If v = 0 AndAlso Not m_ShowZero Then
+      Me.Text = ""
+    Else
+      Me.Text = v.ToString(If(m_CommaFg, "N", "F") & m_DecCount, Globalization.CultureInfo.InvariantCulture)
+    End If
+    m_TextBind = v
+  End Sub
+
+  Private Sub nText_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs)
+    Me.AutoTabKey(m_AutoTab, e)
+  End Sub
+
+  Private Function ParseValue() As Decimal
+    Dim v As Decimal = 0
+    Decimal.TryParse(Me.Text.Replace(",", ""), Globalization.NumberStyles.Number, Globalization.CultureInfo.InvariantCulture, v)
+    Return v
+  End Function
+
+  Private Function RoundValue(ByVal v As Decimal) As Decimal
+    Dim f As Decimal = CDec(Math.Pow(10, m_DecCount))
+    Select Case m_RoundMode
+      Case RoundModeEnum.Round
+        Return Math.Round(v, m_DecCount, MidpointRounding.AwayFromZero)
+      Case RoundModeEnum.Round_Ceiling
+        Return Math.Ceiling(v * f) / f
+      Case RoundModeEnum.Round_Floor
+        Return Math.Floor(v * f) / f
+    End Select
+    Return v
+  End Function
 
 
 End Class
