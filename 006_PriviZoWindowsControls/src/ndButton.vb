@@ -42,13 +42,111 @@ Public Class ndButton
     <Category("PriviZo 属性"), _
      Description("鼠标离开后显示的图片")> _
     Public Property ndImageMouseLeave() As Image
+        Get
+            Return m_imgMouseLeave
+        End Get
+        Set(ByVal value As Image)
+            m_imgMouseLeave = value
+            Me.Image = value '重绘按钮
+        End Set
+    End Property
     <Category("PriviZo 属性"), _
      Description("鼠标移到按钮上时显示的图片")> _
     Public Property ndImageMouseHover() As Image
+        Get
+            Return m_imgMouseHover
+        End Get
+        Set(ByVal value As Image)
+            m_imgMouseHover = value
+        End Set
+    End Property
 
     <Category("PriviZo 属性"), _
      Description("鼠标按下时显示的图片")> _
     Public Property ndImageMouseDown() As Image
+        Get
+            Return m_imgMouseDown
+        End Get
+        Set(ByVal value As Image)
+            m_imgMouseDown = value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' The picture of the current state, unstretched. Setting it redraws the button: the picture
+    ''' stretched by ndSplit, the icon, the text, the more mark and the tooltip text are composed
+    ''' into the PictureBox's image.
+    ''' </summary>
+    <Browsable(False), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)> _
+    Public Shadows Property Image() As Image
+        Get
+            Return m_imgBackImage
+        End Get
+        Set(ByVal value As Image)
+            m_imgBackImage = value
+            If value Is Nothing Then
+                MyBase.Image = Nothing
+                Return
+            End If
+            If m_AutoSize Then Me.Size = value.Size
+            Dim bmp As New Bitmap(Math.Max(1, Me.Width), Math.Max(1, Me.Height))
+            Dim r As New Rectangle(0, 0, bmp.Width, bmp.Height)
+            Using g As Graphics = Graphics.FromImage(bmp)
+                DrawSplit(g, value, ndSplit, r)
+                Dim room As Rectangle = r
+                If m_ShowMoreIcon Then
+                    ' The more mark: a small triangle pointing down at the right.
+                    Dim x As Integer = r.Right - 9, y As Integer = r.Height \ 2 - 1
+                    Using b As New SolidBrush(TextColor())
+                        g.FillPolygon(b, New Point() {New Point(x, y), New Point(x + 5, y), New Point(x + 2, y + 3)})
+                    End Using
+                    room.Width -= 10
+                End If
+                If m_imgIcon IsNot Nothing Then
+                    DrawIcon(g, m_imgIcon, room, m_IconImageAlign)
+                    room = TextRoom(room, m_imgIcon.Width, m_IconImageAlign)
+                ElseIf m_IconHoldPlace Then
+                    room = TextRoom(room, 16, m_IconImageAlign)
+                End If
+                DrawText(g, m_Text, Me.Font, TextColor(), room, m_TextAlign)
+                If m_ToolTipShowOnButton Then
+                    DrawText(g, m_ToolTip, If(m_ToolTipFont, Me.Font), m_ToolTipColor, room, ContentAlignment.BottomCenter)
+                End If
+            End Using
+            MyBase.Image = bmp
+        End Set
+    End Property
+
+    Private Function TextColor() As Color
+        Return If(m_TextColor.IsEmpty, Me.ForeColor, m_TextColor)
+    End Function
+
+    Protected Overrides Sub OnMouseEnter(ByVal e As EventArgs)
+        MyBase.OnMouseEnter(e)
+        If m_imgMouseHover IsNot Nothing Then Me.Image = m_imgMouseHover
+    End Sub
+
+    Protected Overrides Sub OnMouseLeave(ByVal e As EventArgs)
+        MyBase.OnMouseLeave(e)
+        Me.Image = m_imgMouseLeave
+    End Sub
+
+    Protected Overrides Sub OnMouseDown(ByVal e As MouseEventArgs)
+        MyBase.OnMouseDown(e)
+        If e.Button = MouseButtons.Left AndAlso m_imgMouseDown IsNot Nothing Then Me.Image = m_imgMouseDown
+    End Sub
+
+    Protected Overrides Sub OnMouseUp(ByVal e As MouseEventArgs)
+        MyBase.OnMouseUp(e)
+        Me.Image = If(Me.ClientRectangle.Contains(e.Location) AndAlso m_imgMouseHover IsNot Nothing, m_imgMouseHover, m_imgMouseLeave)
+    End Sub
+
+    Protected Overrides Sub OnResize(ByVal e As EventArgs)
+        MyBase.OnResize(e)
+        If Not (Me.Image Is Nothing) Then
+            Me.Image = Me.Image '重绘按钮
+        End If
+    End Sub
     ''' <summary>
     ''' m_AutoSize is written only here. Setting AutoSize directly leaves it unchanged, so this
     ''' getter returns the last value set through ndAutoSize.

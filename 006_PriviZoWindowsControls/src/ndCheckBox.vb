@@ -37,6 +37,21 @@ Public Class ndCheckBox
 
 
     ''' <summary>
+    ''' The image for Checked, stretched by ndSplit into a square at the left, and the text beside
+    ''' it; without that image the usual check box.
+    ''' </summary>
+    Protected Overrides Sub OnPaint(ByVal e As PaintEventArgs)
+        Dim img As Image = If(Me.Checked, Me.imgCheckedImage, Me.imgUnCheckImage)
+        If img Is Nothing Then
+            MyBase.OnPaint(e)
+            Return
+        End If
+        Dim box As New Rectangle(0, 0, Me.Height, Me.Height)
+        DrawSplit(e.Graphics, img, Me.ndSplit, box)
+        DrawText(e.Graphics, Me.Text, Me.Font, Me.ForeColor, Rectangle.FromLTRB(box.Right + 2, 0, Me.Width, Me.Height), Me.TextAlign)
+    End Sub
+
+    ''' <summary>
     ''' Runs once for this class, before the first instance is created.
     ''' </summary>
     Shared Sub New()

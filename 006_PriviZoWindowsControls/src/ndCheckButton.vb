@@ -152,6 +152,58 @@ Public Class ndCheckButton
         End Set
     End Property
 
+    Private Function StateImage() As Image
+        Return ndDraw.StateImage(Me.Checked, m_MouseDown, m_MouseHover, New Image() {m_ImageChecked, m_ImageChecked_MouseHover, m_ImageChecked_MouseDown, m_ImageUnChecked, m_ImageUnChecked_MouseHover, m_ImageUnChecked_MouseDown})
+    End Function
+
+    ''' <summary>
+    ''' The image of the state stretched by ndSplit, the icon at ndIconImageAlign and the text;
+    ''' without images the usual check box.
+    ''' </summary>
+    Protected Overrides Sub OnPaint(ByVal e As PaintEventArgs)
+        m_imgBackImage = StateImage()
+        If m_imgBackImage Is Nothing Then
+            MyBase.OnPaint(e)
+            Return
+        End If
+        DrawSplit(e.Graphics, m_imgBackImage, Me.ndSplit, Me.ClientRectangle)
+        DrawIcon(e.Graphics, m_imgIcon, Me.ClientRectangle, m_IconImageAlign)
+        DrawText(e.Graphics, Me.Text, Me.Font, Me.ForeColor, Me.ClientRectangle, Me.TextAlign)
+    End Sub
+
+    ''' <summary>
+    ''' With ndAutoSize the button takes the size of its image.
+    ''' </summary>
+    Public Overrides Function GetPreferredSize(ByVal proposedSize As Size) As Size
+        Dim img As Image = StateImage()
+        If m_AutoSize AndAlso img IsNot Nothing Then Return img.Size
+        Return MyBase.GetPreferredSize(proposedSize)
+    End Function
+
+    Protected Overrides Sub OnMouseEnter(ByVal e As EventArgs)
+        m_MouseHover = True
+        MyBase.OnMouseEnter(e)
+        Me.Invalidate()
+    End Sub
+
+    Protected Overrides Sub OnMouseLeave(ByVal e As EventArgs)
+        m_MouseHover = False
+        MyBase.OnMouseLeave(e)
+        Me.Invalidate()
+    End Sub
+
+    Protected Overrides Sub OnMouseDown(ByVal e As MouseEventArgs)
+        m_MouseDown = True
+        MyBase.OnMouseDown(e)
+        Me.Invalidate()
+    End Sub
+
+    Protected Overrides Sub OnMouseUp(ByVal e As MouseEventArgs)
+        m_MouseDown = False
+        MyBase.OnMouseUp(e)
+        Me.Invalidate()
+    End Sub
+
     ''' <summary>
     ''' Runs once for this class, before the first instance is created or a shared member is
     ''' used.

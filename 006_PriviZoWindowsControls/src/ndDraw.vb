@@ -70,4 +70,14 @@ Friend Module ndDraw
     Friend Sub DrawIcon(ByVal g As Graphics, ByVal icon As Image, ByVal r As Rectangle, ByVal align As ContentAlignment)
         If icon IsNot Nothing Then g.DrawImage(icon, AlignRect(r, icon.Size, align))
     End Sub
+
+    ''' <summary>
+    ''' The picture of a six-image check or radio button, images given as checked, checked hover,
+    ''' checked down, unchecked, unchecked hover, unchecked down: pressed before hovered before
+    ''' plain, a missing pressed or hovered picture falling back to the plain one.
+    ''' </summary>
+    Friend Function StateImage(ByVal checked As Boolean, ByVal down As Boolean, ByVal hover As Boolean, ByVal imgs() As Image) As Image
+        Dim i As Integer = If(checked, 0, 3)
+        Return If(If(down, imgs(i + 2), If(hover, imgs(i + 1), Nothing)), imgs(i))
+    End Function
 End Module

@@ -36,10 +36,47 @@ Public Class ndLayoutContainer
 
 #End Region
 
+  Private m_Button1, m_Button2, m_Button3, m_Button4, m_StatusRightVisible As Boolean
+
+  ''' <summary>
+  ''' Show or hide the tool buttons.
+  ''' </summary>
   Property Button1() As Boolean
+    Get
+      Return m_Button1
+    End Get
+    Set(ByVal value As Boolean)
+      m_Button1 = value
+      Me.ndButton1.Visible = value
+    End Set
+  End Property
   Property Button2() As Boolean
+    Get
+      Return m_Button2
+    End Get
+    Set(ByVal value As Boolean)
+      m_Button2 = value
+      Me.ndButton2.Visible = value
+    End Set
+  End Property
   Property Button3() As Boolean
+    Get
+      Return m_Button3
+    End Get
+    Set(ByVal value As Boolean)
+      m_Button3 = value
+      Me.ndButton3.Visible = value
+    End Set
+  End Property
   Property Button4() As Boolean
+    Get
+      Return m_Button4
+    End Get
+    Set(ByVal value As Boolean)
+      m_Button4 = value
+      Me.ndButton4.Visible = value
+    End Set
+  End Property
 
   ''' <summary>
   ''' Enables or disables the inner button directly; there is no getter.
@@ -65,8 +102,26 @@ Public Class ndLayoutContainer
     End Set
   End Property
   Public Property ButtonPanelEnabled As Boolean
+    Get
+      Return Me.pnlTools.Enabled
+    End Get
+    Set(ByVal value As Boolean)
+      Me.pnlTools.Enabled = value
+    End Set
+  End Property
 
+  ''' <summary>
+  ''' The title of the info panel (Panel1), drawn at its top.
+  ''' </summary>
   Property ndInfoTitle() As String
+    Get
+      Return m_InfoText
+    End Get
+    Set(ByVal value As String)
+      m_InfoText = value
+      Me.ndPanel1.Invalidate()
+    End Set
+  End Property
   WriteOnly Property ndStatusLeft() As String
     Set(ByVal value As String)
       Me.lbl_Status_Left.Text = value
@@ -85,6 +140,14 @@ Public Class ndLayoutContainer
     End Set
   End Property
   Public Property ndStatusRightVisible() As Boolean
+    Get
+      Return m_StatusRightVisible
+    End Get
+    Set(ByVal value As Boolean)
+      m_StatusRightVisible = value
+      Me.lbl_Status_Right.Visible = value
+    End Set
+  End Property
   ''' <summary>
   ''' Content serialization makes the designer write the panel's children and settings. The
   ''' read-only panel itself is never replaced.
@@ -95,6 +158,13 @@ Public Class ndLayoutContainer
     End Get
   End Property
   Public Property Panel1Width() As Integer
+    Get
+      Return CInt(Me.TableLayoutPanel1.ColumnStyles(0).Width)
+    End Get
+    Set(ByVal value As Integer)
+      Me.TableLayoutPanel1.ColumnStyles(0).Width = value
+    End Set
+  End Property
   <Localizable(False)> <DesignerSerializationVisibility(DesignerSerializationVisibility.Content)> Public ReadOnly Property Panel2() As ndLayoutPanel
     Get
       Return Me.ndPanel2
@@ -121,5 +191,38 @@ Public Class ndLayoutContainer
       Return m_InfoPanelVisible
     End Get
   End Property
+
+  Private Sub ndButton_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ndButton1.Click, ndButton2.Click, ndButton3.Click, ndButton4.Click
+    If sender Is Me.ndButton1 Then RaiseEvent Button1_Click(sender, e)
+    If sender Is Me.ndButton2 Then RaiseEvent Button2_Click(sender, e)
+    If sender Is Me.ndButton3 Then RaiseEvent Button3_Click(sender, e)
+    If sender Is Me.ndButton4 Then RaiseEvent Button4_Click(sender, e)
+  End Sub
+
+  ''' <summary>
+  ''' Dragging the Spliter moves Panel1's right edge, never below m_MinWidth.
+  ''' </summary>
+  Private Sub Spliter_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs) Handles Spliter.MouseDown
+    m_MouseDown = True
+    m_MousePoint = e.Location
+  End Sub
+
+  Private Sub Spliter_MouseMove(ByVal sender As Object, ByVal e As MouseEventArgs) Handles Spliter.MouseMove
+    If m_MouseDown Then Me.Panel1Width = Math.Max(m_MinWidth, Me.Panel1Width + e.X - m_MousePoint.X)
+  End Sub
+
+  Private Sub Spliter_MouseUp(ByVal sender As Object, ByVal e As MouseEventArgs) Handles Spliter.MouseUp
+    m_MouseDown = False
+  End Sub
+
+  Private Sub ndPanel1_VisibleChanged(ByVal sender As Object, ByVal e As EventArgs) Handles ndPanel1.VisibleChanged
+    If Me.ndPanel1.Visible = m_InfoPanelVisible Then Return
+    m_InfoPanelVisible = Me.ndPanel1.Visible
+    RaiseEvent InfoPanelVisibleChanged(Me, New InfoPanel_VisibleChanged_EventArgs(m_InfoPanelVisible))
+  End Sub
+
+  Private Sub ndPanel1_Paint(ByVal sender As Object, ByVal e As PaintEventArgs) Handles ndPanel1.Paint
+    DrawText(e.Graphics, m_InfoText, Me.Font, Me.ForeColor, Me.ndPanel1.ClientRectangle, ContentAlignment.TopLeft)
+  End Sub
 
 End Class

@@ -130,6 +130,60 @@ Public Class ndRadioButton
             m_PadLeft = value
         End Set
     End Property
+    Private Function StateImage() As Image
+        Return ndDraw.StateImage(Me.Checked, m_MouseDown, m_MouseHover, New Image() {ndImageChecked, ndImageCheckedMouseHover, ndImageCheckedMouseDown, ndImageUnChecked, ndImageUnCheckedMouseHover, ndImageUnCheckedMouseDown})
+    End Function
+
+    ''' <summary>
+    ''' The image of the state stretched by ndSplit, the icon at ndIconImageAlign and the text,
+    ''' PadLeft in from the left, in ForeColor_Checked when checked; without images the usual
+    ''' radio button.
+    ''' </summary>
+    Protected Overrides Sub OnPaint(ByVal e As PaintEventArgs)
+        m_imgBackImage = StateImage()
+        If m_imgBackImage Is Nothing Then
+            MyBase.OnPaint(e)
+            Return
+        End If
+        DrawSplit(e.Graphics, m_imgBackImage, Me.ndSplit, Me.ClientRectangle)
+        DrawIcon(e.Graphics, m_imgIcon, Me.ClientRectangle, m_IconImageAlign)
+        Dim color As Color = If(Me.Checked AndAlso Not m_ForeColorChecked.IsEmpty, m_ForeColorChecked, Me.ForeColor)
+        DrawText(e.Graphics, Me.Text, Me.Font, color, Rectangle.FromLTRB(m_PadLeft, 0, Me.Width, Me.Height), Me.TextAlign)
+    End Sub
+
+    ''' <summary>
+    ''' With ndAutoSize the button takes the size of its image.
+    ''' </summary>
+    Public Overrides Function GetPreferredSize(ByVal proposedSize As Size) As Size
+        Dim img As Image = StateImage()
+        If m_AutoSize AndAlso img IsNot Nothing Then Return img.Size
+        Return MyBase.GetPreferredSize(proposedSize)
+    End Function
+
+    Protected Overrides Sub OnMouseEnter(ByVal e As EventArgs)
+        m_MouseHover = True
+        MyBase.OnMouseEnter(e)
+        Me.Invalidate()
+    End Sub
+
+    Protected Overrides Sub OnMouseLeave(ByVal e As EventArgs)
+        m_MouseHover = False
+        MyBase.OnMouseLeave(e)
+        Me.Invalidate()
+    End Sub
+
+    Protected Overrides Sub OnMouseDown(ByVal e As MouseEventArgs)
+        m_MouseDown = True
+        MyBase.OnMouseDown(e)
+        Me.Invalidate()
+    End Sub
+
+    Protected Overrides Sub OnMouseUp(ByVal e As MouseEventArgs)
+        m_MouseDown = False
+        MyBase.OnMouseUp(e)
+        Me.Invalidate()
+    End Sub
+
     ''' <summary>
     ''' Runs once for this class, before the first instance is created or a shared member is
     ''' used.
