@@ -74,10 +74,12 @@ Friend Module ndDraw
     ''' <summary>
     ''' The picture of a six-image check or radio button, images given as checked, checked hover,
     ''' checked down, unchecked, unchecked hover, unchecked down: pressed before hovered before
-    ''' plain, a missing pressed or hovered picture falling back to the plain one.
+    ''' plain, each missing picture falling back to the next.
     ''' </summary>
     Friend Function StateImage(ByVal checked As Boolean, ByVal down As Boolean, ByVal hover As Boolean, ByVal imgs() As Image) As Image
         Dim i As Integer = If(checked, 0, 3)
-        Return If(If(down, imgs(i + 2), If(hover, imgs(i + 1), Nothing)), imgs(i))
+        Dim img As Image = If(down, imgs(i + 2), Nothing)
+        If img Is Nothing AndAlso hover Then img = imgs(i + 1)
+        Return If(img, imgs(i))
     End Function
 End Module
