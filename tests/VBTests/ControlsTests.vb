@@ -204,6 +204,10 @@ Public Class ControlsTests
         Assert.Equal("button2", t.ndClickButton)
         Inner(Of Button)(t, "m_ButtonMore").PerformClick()
         Assert.Equal(1, more)
+        ' Button1 without an image of its own shows the library's NDDate picture.
+        t.ndButton1 = True
+        t.Height = 30
+        Assert.NotNull(Inner(Of Button)(t, "m_Button1").Image)
     End Sub
 
     <Fact>
