@@ -109,8 +109,11 @@ Public Class ControlsTests
         Fire(c, "OnMouseLeave", EventArgs.Empty)
         Fire(c, "OnMouseUp", New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0))
         Assert.True(Same(Shown(c).GetPixel(20, 10), Color.Lime))
-        c.ndAutoSize = True
-        Assert.Equal(New Size(10, 10), c.GetPreferredSize(Size.Empty))
+        Using f As New Form()
+            f.Controls.Add(c)
+            c.ndAutoSize = True
+            Assert.Equal(New Size(10, 10), c.Size)
+        End Using
     End Sub
 
     <Fact>
@@ -208,6 +211,11 @@ Public Class ControlsTests
         t.ndButton1 = True
         t.Height = 30
         Assert.NotNull(Inner(Of Button)(t, "m_Button1").Image)
+        ' The border: one frame in ndBRColor1, and for Fixed3D a second one inside in ndBRColor2.
+        Assert.True(Same(Shown(t).GetPixel(0, 10), Color.RoyalBlue))
+        Assert.False(Same(Shown(t).GetPixel(1, 10), Color.Orange))
+        t.BorderStyle = ndTextBase.ndBorderStyle.Fixed3D
+        Assert.True(Same(Shown(t).GetPixel(1, 10), Color.Orange))
     End Sub
 
     <Fact>
