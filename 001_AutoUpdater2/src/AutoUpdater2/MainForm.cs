@@ -69,6 +69,8 @@ namespace AutoUpdater2
         {
             // With the "check" argument the window stays hidden while checking. The process then
             // quits on its own if nothing is found or an error occurs.
+            // Mono raises Shown again when this handler shows the form; the check starts once.
+            Shown -= MainForm_Shown;
             ShowForm(!CheckCmd("check"));
             m_updater.CheckUpdate();
         }

@@ -203,7 +203,7 @@ namespace AutoUpdater2
             this.m_strOptLastDate = IniClass.GetIniSectionKey("OptUpdate", "LastDate", upgradeUrl);
             string updateHistoryUrl = IniClass.GetIniSectionKey("Update", "HisUrl", upgradeUrl);
             string optUpdateHistoryUrl = IniClass.GetIniSectionKey("OptUpdate", "HisUrl", upgradeUrl);
-            string strLast = IniClass.GetIniSectionKey("Upgrade", "LastUpgrade", upgradeUrl);
+            string strLast = IniClass.GetIniSectionKey("Upgrade", "LastUpgrade", FolderUtility.ConfigInifile);
             bool bNeedMustUpdate = false;
             bool bNeedOptUpdate = false;
             try
