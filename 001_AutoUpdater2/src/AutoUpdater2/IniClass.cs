@@ -12,7 +12,7 @@ namespace AutoUpdater2
         [DllImport("kernel32")]
         private static extern int GetPrivateProfileSectionA(string lpAppName, string lpReturnedString, int nSize, string lpFileName);
         [DllImport("kernel32")]
-        private static extern int WritePrivateProfileSectionA(string lpApplicationName, string lpAllKeyName, string lpFileName);
+        private static extern int WritePrivateProfileSectionA(string lpApplicationName, byte[] lpAllKeyName, string lpFileName);
 
         #region static Function
 
@@ -87,7 +87,8 @@ namespace AutoUpdater2
             // The section API expects a list of "key=value" entries each ended by a null; one null
             // is appended if missing.
             sAllKey += sAllKey.EndsWith("\0") ? "" : "\0";
-            WritePrivateProfileSectionA(sSection, sAllKey, sIniFileName);
+            // Mono's string marshalling stops at the first null, so the list is passed as bytes.
+            WritePrivateProfileSectionA(sSection, System.Text.Encoding.Default.GetBytes(sAllKey), sIniFileName);
         }
 
         public static int GetIniSectionCount(string sIniFileName)

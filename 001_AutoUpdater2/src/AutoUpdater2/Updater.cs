@@ -643,9 +643,9 @@ namespace AutoUpdater2
         private static bool IsInsideFolder(string folder, string target)
         {
             string root = Path.GetFullPath(folder);
-            if (!root.EndsWith(@"\"))
+            if (!root.EndsWith(Path.DirectorySeparatorChar.ToString()))
             {
-                root += @"\";
+                root += Path.DirectorySeparatorChar;
             }
             return Path.GetFullPath(target).StartsWith(root, StringComparison.OrdinalIgnoreCase);
         }
