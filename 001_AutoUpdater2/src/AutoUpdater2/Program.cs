@@ -20,6 +20,7 @@ namespace AutoUpdater2
     static class Program
     {
         private static Mutex _singleton;
+        private static FileStream _singletonFile;
         /// <summary>
         /// 应用程序的主入口点。
         /// </summary>
@@ -30,6 +31,17 @@ namespace AutoUpdater2
             // The named mutex is held for the process lifetime through the static field, so a
             // second copy sees it already owned and quits.
             _singleton = new Mutex(true, "91pcsuite_2_0_updater", out ret);
+            // Under Mono a named mutex is seen only inside its own process; a lock held on a file
+            // of the same name in the temp folder shows the first copy to a second one.
+            try
+            {
+                _singletonFile = new FileStream(Path.GetTempPath() + "91pcsuite_2_0_updater", FileMode.OpenOrCreate, FileAccess.ReadWrite, FileShare.ReadWrite);
+                _singletonFile.Lock(0, 1);
+            }
+            catch (IOException)
+            {
+                ret = false;
+            }
             if (!ret)
             {
                 System.Windows.Forms.MessageBox.Show("更新程序已经在运行。", "提示", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Information);
@@ -96,10 +108,20 @@ namespace AutoUpdater2
             Process[] myProcess = Process.GetProcesses();
             foreach (Process tmp in myProcess)
             {
+                // Mono reads a process's name only when asked; one that has ended by then is passed.
+                string name;
+                try
+                {
+                    name = tmp.ProcessName.ToLower();
+                }
+                catch (InvalidOperationException)
+                {
+                    continue;
+                }
                 // GetMainApp is called again for each process, so the settings file can be reread
                 // many times.
-                if (tmp.ProcessName.ToLower() == Path.GetFileNameWithoutExtension(GetMainApp()).ToLower()
-                        || tmp.ProcessName.ToLower() == "phonedaemon")
+                if (name == Path.GetFileNameWithoutExtension(GetMainApp()).ToLower()
+                        || name == "phonedaemon")
                 {
                     // Without bKill the first match returns at once; with it every match is killed
                     // and waited on for up to ten seconds each.
