@@ -20,6 +20,7 @@ namespace AutoUpdater2
         private Updater m_updater;
         private delegate void DelegateStandardPattern(object sender, UpdateEventArgs args);
         private HtmlDocument m_doc;
+        private System.Threading.SynchronizationContext m_context;
 
         private enum OPERATION
         {
@@ -62,6 +63,7 @@ namespace AutoUpdater2
             Stream htmlStream = asm.GetManifestResourceStream(asm.GetName().Name + ".UpdateInfo.htm");
             webBrowser1.DocumentStream = htmlStream;
             FolderUtility.CheckFolder();
+            m_context = System.Threading.SynchronizationContext.Current;
             ShowForm(false);
         }
 
@@ -332,7 +334,9 @@ namespace AutoUpdater2
             if (InvokeRequired)
             {
                 DelegateStandardPattern handler = new DelegateStandardPattern(UpdaterEventHander);
-                Invoke(handler, sender, args);
+                // Mono recreates the form's handle when ShowInTaskbar changes, and Invoke fails while
+                // there is none; the UI thread's context hands the event over through its own handle.
+                m_context.Send(delegate { handler(sender, args); }, null);
                 return;
             }
             switch (args.Type)
