@@ -203,7 +203,7 @@ namespace AutoUpdater2
             this.m_strOptLastDate = IniClass.GetIniSectionKey("OptUpdate", "LastDate", upgradeUrl);
             string updateHistoryUrl = IniClass.GetIniSectionKey("Update", "HisUrl", upgradeUrl);
             string optUpdateHistoryUrl = IniClass.GetIniSectionKey("OptUpdate", "HisUrl", upgradeUrl);
-            string strLast = IniClass.GetIniSectionKey("Upgrade", "LastUpgrade", upgradeUrl);
+            string strLast = IniClass.GetIniSectionKey("Upgrade", "LastUpgrade", FolderUtility.ConfigInifile);
             bool bNeedMustUpdate = false;
             bool bNeedOptUpdate = false;
             try
@@ -643,9 +643,9 @@ namespace AutoUpdater2
         private static bool IsInsideFolder(string folder, string target)
         {
             string root = Path.GetFullPath(folder);
-            if (!root.EndsWith(@"\"))
+            if (!root.EndsWith(Path.DirectorySeparatorChar.ToString()))
             {
-                root += @"\";
+                root += Path.DirectorySeparatorChar;
             }
             return Path.GetFullPath(target).StartsWith(root, StringComparison.OrdinalIgnoreCase);
         }
