@@ -117,8 +117,11 @@ Public Class InstallForm
         btnYes.Enabled = False
         lbl_Status.Text = "Connecting to the phone..."
         Application.DoEvents()
-        ndMobile = New iPhoneInterface()
-        ndMobile.ConnectMode = ConnectMode.USB
+        If ndMobile Is Nothing Then
+            ' One connection a form: it follows the phone being plugged in until Yes is pressed again.
+            ndMobile = New iPhoneInterface()
+            ndMobile.ConnectMode = ConnectMode.USB
+        End If
         If Not ndMobile.IsConnected Then
             lbl_Status.Text = "No phone is connected: connect the phone and press Yes again."
             btnYes.Enabled = True
