@@ -98,6 +98,12 @@ Partial Friend Class iPhone
 	End Function
 
 	''' <summary>
+	''' The subscribed connections: the library calls their callbacks for as long as the process runs,
+	''' so they are kept from the garbage collector.
+	''' </summary>
+	Private Shared subscribed As New List(Of iPhone)
+
+	''' <summary>
 	''' Subscribes to the library's device notifications and to its DFU and recovery notifications.
 	''' </summary>
 	Private Sub CreateNewConnection()
@@ -107,6 +113,9 @@ Partial Friend Class iPhone
 		drn3 = Sub(d) RaiseEvent DfuDisconnect(Me, EventArgs.Empty)
 		drn4 = Sub(d) RaiseEvent RecoveryModeLeave(Me, EventArgs.Empty)
 		Dim notification As IntPtr
+		SyncLock subscribed
+			subscribed.Add(Me)
+		End SyncLock
 		AMDeviceNotificationSubscribe(dnc, 0, 0, 0, notification)
 		AMRestoreRegisterForDeviceNotifications(drn1, drn2, drn3, drn4, 0, IntPtr.Zero)
 	End Sub
