@@ -366,6 +366,7 @@ namespace PriviZo.Functions.RssNews.RssUtility
         /// <returns></returns>
         public string UploadNews()
         {
+            dtLevel = DateTime.Now.Subtract(new TimeSpan(oldDays, 0, 0, 0));
             DirectoryInfo rssnewsDic = new DirectoryInfo(StaticCheckClass.LocalNewsDic);
             if (!rssnewsDic.Exists)
             {
