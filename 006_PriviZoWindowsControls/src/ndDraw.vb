@@ -2,13 +2,13 @@
 ''' Drawing shared by the controls: images stretched by ndSplit, and pictures and text placed by a
 ''' ContentAlignment.
 ''' </summary>
-Friend Module ndDraw
+Public Module ndDraw
 
     ''' <summary>
     ''' Draws img stretched to r. split is "Width1,Height1,Width2,Height2": the margins of the image
     ''' kept unstretched at the left, top, right and bottom; the middle is stretched.
     ''' </summary>
-    Friend Sub DrawSplit(ByVal g As Graphics, ByVal img As Image, ByVal split As String, ByVal r As Rectangle)
+    Public Sub DrawSplit(ByVal g As Graphics, ByVal img As Image, ByVal split As String, ByVal r As Rectangle)
         If img Is Nothing Then Return
         Dim m() As Integer = {0, 0, 0, 0}
         If Not String.IsNullOrEmpty(split) Then
