@@ -78,7 +78,7 @@ namespace PriviZo.Windows.Forms
             base.OnPaintBackground(e);
             if (background != null)
             {
-                SPLIT_HELPER(e.Graphics, background, ClientRectangle, split);
+                PriviZo.Windows.Controls.ndDraw.DrawSplit(e.Graphics, background, split, ClientRectangle);
             }
             TextRenderer.DrawText(e.Graphics, Text, Font, new Point(10, 10), ForeColor);
         }
