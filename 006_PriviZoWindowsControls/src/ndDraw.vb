@@ -70,4 +70,16 @@ Public Module ndDraw
     Friend Sub DrawIcon(ByVal g As Graphics, ByVal icon As Image, ByVal r As Rectangle, ByVal align As ContentAlignment)
         If icon IsNot Nothing Then g.DrawImage(icon, AlignRect(r, icon.Size, align))
     End Sub
+
+    ''' <summary>
+    ''' The picture of a six-image check or radio button, images given as checked, checked hover,
+    ''' checked down, unchecked, unchecked hover, unchecked down: pressed before hovered before
+    ''' plain, each missing picture falling back to the next.
+    ''' </summary>
+    Friend Function StateImage(ByVal checked As Boolean, ByVal down As Boolean, ByVal hover As Boolean, ByVal imgs() As Image) As Image
+        Dim i As Integer = If(checked, 0, 3)
+        Dim img As Image = If(down, imgs(i + 2), Nothing)
+        If img Is Nothing AndAlso hover Then img = imgs(i + 1)
+        Return If(img, imgs(i))
+    End Function
 End Module
