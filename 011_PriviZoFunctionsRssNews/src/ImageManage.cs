@@ -1,4 +1,5 @@
 using System.Drawing;
+using System.IO;
 
 namespace PriviZo.Functions.ImageEdit
 {
@@ -12,7 +13,9 @@ namespace PriviZo.Functions.ImageEdit
         /// </summary>
         public static Image ZoonInByWeidth(string file, int width)
         {
-            using (Image source = Image.FromFile(file))
+            // From a stream: GDI+ under Mono opens a path itself, without MONO_IOMAP's backslashes.
+            using (FileStream stream = File.OpenRead(file))
+            using (Image source = Image.FromStream(stream))
             {
                 int height = (int)((long)source.Height * width / source.Width);
                 if (height < 1)

@@ -30,7 +30,12 @@ public class RssTests : IDisposable
             File.Delete(f);
         if (Directory.Exists(StaticCheckClass.LocalNewsDic))
             Directory.Delete(StaticCheckClass.LocalNewsDic, true);
-        StaticCheckClass.ndMobile = RssPhone.Connect(phone);
+        Directory.CreateDirectory(phone + "/private/var/root/Media/ndDaemon/cmd");
+        File.WriteAllText(phone + "/device.values", "SerialNumber=RSS01\nProductVersion=3.1.2\n");
+        Environment.SetEnvironmentVariable("PHONE_ROOT", phone);
+        var mobile = new iPhoneInterface();
+        mobile.ConnectMode = ConnectMode.USB;
+        StaticCheckClass.ndMobile = mobile;
         string dir = Path.GetDirectoryName(typeof(RssTests).Assembly.Location);
         while (!File.Exists(dir + "/stubs/newsserver/newsserver.py"))
             dir = Path.GetDirectoryName(dir);
@@ -194,7 +199,7 @@ public class RssTests : IDisposable
         string blog = StaticCheckClass.LocalNewsDic + "Mine\\Blog\\";
         Assert.Contains("Hello", File.ReadAllText(blog + "Fresh(" + fresh.Replace(':', '_') + ").html"));
         Assert.False(File.Exists(blog + "Had(" + had.Replace(':', '_') + ").html"));
-        using (Image image = Image.FromFile(Directory.GetFiles(blog + "NdImages")[0]))
+        using (Image image = Image.FromStream(File.OpenRead(Directory.GetFiles(blog + "NdImages")[0])))
             Assert.Equal(new Size(280, 50), image.Size);
         Assert.True(File.Exists(StaticCheckClass.LocalNewsDic + "Suite\\Headlines\\" + story));
         // Had is on the phone without rss.db there: it enters the database as old news.
@@ -215,7 +220,7 @@ public class RssTests : IDisposable
         Assert.Equal(new[] { target + fresh }, Directory.GetFiles(target));
         Assert.Contains("/var/mobile/Media", File.ReadAllText(target + fresh));
         Assert.Single(Directory.GetFiles(target + "NdImages"));
-        Assert.Contains("PandaReader", RssPhone.DaemonLog(phone));
+        Assert.Contains("PandaReader", File.ReadAllText(phone + "/daemon.log"));
     }
 
     [Fact]

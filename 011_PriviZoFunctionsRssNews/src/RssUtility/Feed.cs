@@ -632,7 +632,11 @@ namespace PriviZo.Functions.RssNews.RssUtility
                         {
                             Image image = ImageManage.ZoonInByWeidth(Folder.TempFolder + fileName, 280);
                             Size size = image.Size;
-                            image.Save(channelPath + imagePath, System.Drawing.Imaging.ImageFormat.Jpeg);
+                            // Through a stream: GDI+ under Mono opens a path itself, without MONO_IOMAP's backslashes.
+                            using (FileStream stream = new FileStream(channelPath + imagePath, FileMode.Create))
+                            {
+                                image.Save(stream, System.Drawing.Imaging.ImageFormat.Jpeg);
+                            }
                             image.Dispose();
                             GC.Collect();
                             singleNewsSize += (int)new FileInfo(channelPath + imagePath).Length;
