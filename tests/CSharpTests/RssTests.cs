@@ -47,7 +47,9 @@ public class RssTests : IDisposable
     {
         server.Kill();
         server.WaitForExit();
-        Directory.Delete(root, true);
+        // The phone's folder itself stays: the stand-in would report an unplugged phone on another thread.
+        foreach (string d in Directory.GetDirectories(phone)) Directory.Delete(d, true);
+        Directory.Delete(data, true);
     }
 
     string OnPhone(string path) { return phone + path; }
