@@ -48,6 +48,7 @@ Partial Class ndTextBase
     '
     'ndTextBase
     '
+    Me.BackColor = System.Drawing.SystemColors.Window
     Me.Controls.Add(Me.m_TextBox)
     Me.Controls.Add(Me.m_Button1)
     Me.Controls.Add(Me.m_Button2)

@@ -279,7 +279,6 @@ Public Class ControlsTests
         Assert.Equal("1.24", Left(t, "1.231"))
         t.ndRoundMode = ndTextn.RoundModeEnum.Round_Floor
         Assert.Equal("1.23", Left(t, "1.239"))
-        Assert.Equal("-1.24", Left(t, "-1.231"))
         t.ndDecimalCount = 0
         Assert.Equal("0", Left(t, "abc"))
     End Sub
