@@ -19,6 +19,7 @@ public class RssTests : IDisposable
 {
     readonly string root = Path.Combine(Path.GetTempPath(), "rss" + Guid.NewGuid().ToString("N"));
     readonly string phone, data;
+    readonly string[] temps;
     Process server;
 
     public RssTests()
@@ -26,10 +27,11 @@ public class RssTests : IDisposable
         phone = root + "/phone";
         data = root + "/data";
         Directory.CreateDirectory(data);
-        foreach (string f in new[] { StaticCheckClass.LocalIniPath, StaticCheckClass.LocalUserDefineChannelPath, Folder.TempFolder + "channels.ini", Folder.TempFolder + "rss.db" })
+        foreach (string f in new[] { StaticCheckClass.LocalIniPath, StaticCheckClass.LocalUserDefineChannelPath, Folder.TempFolder + "channels.ini", Folder.TempFolder + "rss.db", Folder.TempFolder + "pic.png" })
             File.Delete(f);
         if (Directory.Exists(StaticCheckClass.LocalNewsDic))
             Directory.Delete(StaticCheckClass.LocalNewsDic, true);
+        temps = Directory.GetFiles(Directory.CreateDirectory(Folder.TempFolder).FullName);
         Directory.CreateDirectory(phone + "/private/var/root/Media/ndDaemon/cmd");
         File.WriteAllText(phone + "/device.values", "SerialNumber=RSS01\nProductVersion=3.1.2\n");
         Environment.SetEnvironmentVariable("PHONE_ROOT", phone);
@@ -50,6 +52,11 @@ public class RssTests : IDisposable
         // The phone's folder itself stays: the stand-in would report an unplugged phone on another thread.
         foreach (string d in Directory.GetDirectories(phone)) Directory.Delete(d, true);
         Directory.Delete(data, true);
+        // Folder is the runner's folder under xunit: what the jobs left there goes, so that no later run reads it.
+        foreach (string f in Directory.GetFiles(Directory.CreateDirectory(Folder.TempFolder).FullName))
+            if (Array.IndexOf(temps, f) < 0) File.Delete(f);
+        if (Directory.Exists(StaticCheckClass.LocalNewsDic))
+            Directory.Delete(StaticCheckClass.LocalNewsDic, true);
     }
 
     string OnPhone(string path) { return phone + path; }
