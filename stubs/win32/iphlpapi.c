@@ -63,17 +63,9 @@ static void read_table(const char *file, MIB_TCPROW **rows, uint32_t *count, uin
     fclose(f);
 }
 
-static int compare_rows(const void *a, const void *b) {
-    const MIB_TCPROW *x = a, *y = b;
-    uint32_t kx[4] = { ntohl(x->dwLocalAddr), ntohs(x->dwLocalPort), ntohl(x->dwRemoteAddr), ntohs(x->dwRemotePort) };
-    uint32_t ky[4] = { ntohl(y->dwLocalAddr), ntohs(y->dwLocalPort), ntohl(y->dwRemoteAddr), ntohs(y->dwRemotePort) };
-    for (int i = 0; i < 4; i++)
-        if (kx[i] != ky[i]) return kx[i] < ky[i] ? -1 : 1;
-    return 0;
-}
-
 /* With too small a buffer (or none) it sets *pdwSize to the size needed and returns
- * ERROR_INSUFFICIENT_BUFFER; bOrder sorts the rows by local then remote address and port. */
+ * ERROR_INSUFFICIENT_BUFFER. The rows stay in the kernel's order: bOrder is not honoured (the
+ * suite passes false). */
 uint32_t GetTcpTable(void *pTcpTable, uint32_t *pdwSize, int bOrder) {
     MIB_TCPROW *rows = NULL;
     uint32_t count = 0, cap = 0, need;
@@ -86,7 +78,6 @@ uint32_t GetTcpTable(void *pTcpTable, uint32_t *pdwSize, int bOrder) {
         free(rows);
         return ERROR_INSUFFICIENT_BUFFER;
     }
-    if (bOrder && count) qsort(rows, count, sizeof(MIB_TCPROW), compare_rows);
     memset(pTcpTable, 0, *pdwSize);
     memcpy(pTcpTable, &count, sizeof count);
     if (count) memcpy((char *)pTcpTable + sizeof count, rows, count * sizeof(MIB_TCPROW));

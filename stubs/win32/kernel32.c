@@ -182,29 +182,6 @@ int GetPrivateProfileStringA(const char *app, const char *key, const char *def, 
     return len;
 }
 
-int GetPrivateProfileSectionA(const char *app, char *buf, int size, const char *file)
-{
-    Ini ini;
-    char name[1024], entry[2048], line[3072];
-    const char *value;
-    int len = 0, end, sec;
-    if (buf == NULL || size < 2) return 0;
-    ini_load(file, &ini);
-    sec = app ? find_section(&ini, app, &end) : -1;
-    for (int i = sec + 1; sec >= 0 && i < end; i++) {
-        if (!key_name(ini.line[i], name, sizeof name, &value)) continue;
-        trim_copy(value, value + strlen(value), entry, sizeof entry);
-        snprintf(line, sizeof line, "%s=%s", name, entry);
-        int n = list_add(buf, size, len, line);
-        if (n < 0) break;
-        len = n;
-    }
-    buf[len] = 0;
-    buf[len + 1 < size ? len + 1 : len] = 0;
-    ini_free(&ini);
-    return len;
-}
-
 int WritePrivateProfileStringA(const char *app, const char *key, const char *str, const char *file)
 {
     Ini ini;

@@ -1,7 +1,6 @@
 using System;
 using System.IO;
 using System.Net;
-using System.Net.Sockets;
 using System.Threading;
 using PriviZo.SDK.Utility;
 using Xunit;
@@ -23,11 +22,7 @@ namespace CSharpTests
         {
             new Random(1).NextBytes(content);
             Directory.CreateDirectory(folder);
-            TcpListener probe = new TcpListener(IPAddress.Loopback, 0);
-            probe.Start();
-            int port = ((IPEndPoint)probe.LocalEndpoint).Port;
-            probe.Stop();
-            baseUrl = "http://127.0.0.1:" + port + "/";
+            baseUrl = "http://127.0.0.1:" + P2PDownloadTests.FreePort() + "/";
             listener.Prefixes.Add(baseUrl);
             listener.Start();
             new Thread(Serve) { IsBackground = true }.Start();
