@@ -107,17 +107,19 @@ Partial Public Class iPhoneInterface
     End Function
 
     Public Function CopyToPhone(ByVal pcFile As String, ByVal phoneFile As String) As Boolean
-        Try
-            m_iPhone.Copy(pcFile, phoneFile)
-            Return True
-        Catch ex As Exception
-            Return False
-        End Try
+        Return Succeeds(Sub() m_iPhone.Copy(pcFile, phoneFile))
     End Function
 
     Public Function DownFromPhone(ByVal phoneFile As String, ByVal pcFile As String) As Boolean
+        Return Succeeds(Sub() m_iPhone.Download(phoneFile, pcFile))
+    End Function
+
+    ''' <summary>
+    ''' Whether work ran without an error.
+    ''' </summary>
+    Private Shared Function Succeeds(ByVal work As Action) As Boolean
         Try
-            m_iPhone.Download(phoneFile, pcFile)
+            work()
             Return True
         Catch ex As Exception
             Return False
@@ -145,12 +147,7 @@ Partial Public Class iPhoneInterface
     ''' Drops the command as a new file into the daemon's command folder, where the daemon takes it.
     ''' </summary>
     Private Function DaemonCommand(ByVal command As String) As Boolean
-        Try
-            m_iPhone.WriteAllBytes(iPhoneCommonPath.DaemonCmdFolder & "/" & Guid.NewGuid().ToString("N"), Encoding.UTF8.GetBytes(command))
-            Return True
-        Catch ex As Exception
-            Return False
-        End Try
+        Return Succeeds(Sub() m_iPhone.WriteAllBytes(iPhoneCommonPath.DaemonCmdFolder & "/" & Guid.NewGuid().ToString("N"), Encoding.UTF8.GetBytes(command)))
     End Function
 #End Region
 End Class

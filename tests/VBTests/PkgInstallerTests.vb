@@ -136,13 +136,10 @@ Public Class PkgInstallerTests
 
     ''' <summary>
     ''' A stand-in phone folder (stubs/mobiledevice): PHONE_ROOT names it, device.values gives its values.
-    ''' It stays until the next run: unplugging it would call back iPhone objects that nothing holds.
     ''' </summary>
     Private Function UsePhone(ByVal make As Boolean) As String
         Dim root As String = Path.Combine(m_dir, "phone")
         If make Then
-            root = Path.Combine(Path.GetTempPath(), "PkgInstallerTests_phone")
-            If Directory.Exists(root) Then Directory.Delete(root, True)
             Directory.CreateDirectory(root)
             IO.File.WriteAllText(Path.Combine(root, "device.values"), "SerialNumber=PKG1" & vbLf & "ProductVersion=3.1.2" & vbLf & "DeviceName=Test phone" & vbLf)
         End If
