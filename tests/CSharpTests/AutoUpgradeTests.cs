@@ -3,7 +3,6 @@ using System.Collections.Generic;
 using System.Diagnostics;
 using System.IO;
 using System.Linq;
-using System.Net;
 using System.Net.Sockets;
 using System.Runtime.InteropServices;
 using System.Threading;
@@ -52,7 +51,7 @@ namespace CSharpTests {
         private void Publish() {
             string dir = typeof(AutoUpgradeTests).Assembly.Location, script;
             while (!File.Exists(script = Path.Combine(dir, "stubs/updateserver/publish.py"))) dir = Path.GetDirectoryName(dir);
-            int port = FreePort();
+            int port = P2PDownloadTests.FreePort();
             string site = Path.Combine(_root, "site"), url = "http://127.0.0.1:" + port + "/";
             Process.Start(new ProcessStartInfo("python3", string.Format("\"{0}\" \"{1}\" \"{2}\" {3} --history \"修复若干问题\"", script, _new, site, url)) { UseShellExecute = false }).WaitForExit();
             _server = Process.Start(new ProcessStartInfo("python3", string.Format("-m http.server {0} --bind 127.0.0.1 --directory \"{1}\"", port, site)) { UseShellExecute = false, RedirectStandardError = true, RedirectStandardOutput = true });
@@ -61,14 +60,6 @@ namespace CSharpTests {
                 catch (SocketException) { Thread.Sleep(100); }
             }
             IniClass.SetIniSectionKey("Upgrade", "URL", url + "update.ini", FolderUtility.ConfigInifile);
-        }
-
-        private static int FreePort() {
-            TcpListener l = new TcpListener(IPAddress.Loopback, 0);
-            l.Start();
-            int port = ((IPEndPoint)l.LocalEndpoint).Port;
-            l.Stop();
-            return port;
         }
 
         /// <summary>Starts one step of the updater and collects its events until it ends or fails.</summary>
@@ -121,8 +112,20 @@ namespace CSharpTests {
         }
 
         [Fact]
+        public void AutoUpgradeCheckSkipsASiteOlderThanTheLastUpgrade() {
+            // The main program (here the updater itself, file version 1.0.0.0) has the site's version.
+            Write(_app + "Settings.ini", "[Upgrade]\r\nMainApp=" + typeof(Updater).Assembly.Location + "\r\nLastUpgrade=99991231235959\r\n");
+            Write(_app + "old.txt", "old");
+            Write(_new + "old.txt", "new");
+            Publish();
+            Updater updater = new Updater();
+            Assert.Equal(EVENT_TYPE.CHECK_FINISHED, Check(updater).Last().Type);
+            Assert.Equal(0, updater.MustCount);
+        }
+
+        [Fact]
         public void AutoUpgradeCheckOfAnUnreachableServerIsAnError() {
-            IniClass.SetIniSectionKey("Upgrade", "URL", "http://127.0.0.1:" + FreePort() + "/update.ini", FolderUtility.ConfigInifile);
+            IniClass.SetIniSectionKey("Upgrade", "URL", "http://127.0.0.1:" + P2PDownloadTests.FreePort() + "/update.ini", FolderUtility.ConfigInifile);
             UpdateEventArgs last = Check(new Updater()).Last();
             Assert.Equal(EVENT_TYPE.ERROR, last.Type);
             Assert.Equal("无法联系升级服务器", last.ToString());

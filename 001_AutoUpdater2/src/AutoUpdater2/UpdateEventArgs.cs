@@ -38,8 +38,6 @@ namespace AutoUpdater2
                     return string.Format("正在下载更新文件 {0}/{1}", this.Finished, this.Total);
                 case EVENT_TYPE.UPGRADING:
                     return string.Format("正在升级 {0}/{1}", this.Finished, this.Total);
-                case EVENT_TYPE.ERROR:
-                    return "更新出错";
                 default:
                     return this.Type.ToString();
             }
