@@ -177,9 +177,14 @@ namespace CSharpTests {
         [Fact]
         public void AutoUpgradeInstallReplacesTheUpdaterFirst() {
             Write(_new + "AutoUpgrade.exe", "new updater");
+            Write(_app + "AutoUpgrade.exe", "running updater");
             Updater updater = CheckedUpdate();
             Download(updater);
-            Assert.Equal(EVENT_TYPE.SELF_UPGRADE, Install(updater).Last().Type);
+            // The running updater's file stays as it is under it (Mono maps it).
+            using (StreamReader running = new StreamReader(_app + "AutoUpgrade.exe")) {
+                Assert.Equal(EVENT_TYPE.SELF_UPGRADE, Install(updater).Last().Type);
+                Assert.Equal("running updater", running.ReadToEnd());
+            }
             Assert.Equal("new updater", File.ReadAllText(_app + "AutoUpgrade.exe"));
             Assert.Equal("old", File.ReadAllText(_app + "old.txt"));
             string sections = IniClass.GetIniAllSection(FolderUtility.UpdateFileList);

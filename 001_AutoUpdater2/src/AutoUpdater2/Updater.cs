@@ -614,6 +614,9 @@ namespace AutoUpdater2
                             {
                                 Directory.CreateDirectory(path);
                             }
+                            // Under Mono the running AutoUpgrade.exe is mapped from its file: a new file takes its
+                            // place, so that the old one is not rewritten under it.
+                            File.Delete(target);
                             FileStream streamWriter = File.Create(target);
                             int size = 0x800;
                             byte[] data = new byte[0x7ff];
