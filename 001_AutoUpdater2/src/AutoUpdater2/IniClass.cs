@@ -87,8 +87,9 @@ namespace AutoUpdater2
             // The section API expects a list of "key=value" entries each ended by a null; one null
             // is appended if missing.
             sAllKey += sAllKey.EndsWith("\0") ? "" : "\0";
-            // Mono's string marshalling stops at the first null, so the list is passed as bytes.
-            WritePrivateProfileSectionA(sSection, System.Text.Encoding.Default.GetBytes(sAllKey), sIniFileName);
+            // Mono's string marshalling stops at the first null, so the list is passed as bytes,
+            // ended by a second null where a string's terminator would stand.
+            WritePrivateProfileSectionA(sSection, System.Text.Encoding.Default.GetBytes(sAllKey + "\0"), sIniFileName);
         }
 
         public static int GetIniSectionCount(string sIniFileName)
