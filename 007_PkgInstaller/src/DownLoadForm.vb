@@ -52,10 +52,7 @@ Public Class DownLoadForm
             DownloadFailed(e.Error)
         Else
             progressSche.Value = 100
-            Dim frmInstall As New InstallForm(m_fileName)
-            AddHandler frmInstall.FormClosed, Sub() Me.Close()
-            Me.Hide()
-            frmInstall.Show()
+            InstallForm.HandOn(Me, m_fileName)
         End If
     End Sub
 

@@ -54,6 +54,16 @@ Public Class InstallForm
         m_pxlfile = pxlfile
     End Sub
 
+    ''' <summary>
+    ''' Shows the install of the package in place of the form that hands it on; that form closes with it.
+    ''' </summary>
+    Friend Shared Sub HandOn(ByVal from As Form, ByVal pxlfile As String)
+        Dim frmInstall As New InstallForm(pxlfile)
+        AddHandler frmInstall.FormClosed, Sub() from.Close()
+        from.Hide()
+        frmInstall.Show()
+    End Sub
+
     Private Const PXL_PROGID As String = "PkgInstaller.pxl"
     Private Const LINK_PROTOCOL As String = "Zenranor"
     ''' <summary>

@@ -47,10 +47,7 @@ Public Class PkgInfoForm
     ''' Hands the package to InstallForm; this form closes, and so ends the program, with it.
     ''' </summary>
     Private Sub btn_Install_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btn_Install.Click
-        Dim frmInstall As New InstallForm(m_pxlfile)
-        AddHandler frmInstall.FormClosed, Sub() Me.Close()
-        Me.Hide()
-        frmInstall.Show()
+        InstallForm.HandOn(Me, m_pxlfile)
     End Sub
 
     Private Sub btn_OK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)

@@ -76,10 +76,7 @@ namespace PriviZo.Windows.Forms
         protected override void OnPaintBackground(PaintEventArgs e)
         {
             base.OnPaintBackground(e);
-            if (background != null)
-            {
-                PriviZo.Windows.Controls.ndDraw.DrawSplit(e.Graphics, background, split, ClientRectangle);
-            }
+            PriviZo.Windows.Controls.ndDraw.DrawSplit(e.Graphics, background, split, ClientRectangle);
             TextRenderer.DrawText(e.Graphics, Text, Font, new Point(10, 10), ForeColor);
         }
 
