@@ -27,7 +27,11 @@ Public Module ndDraw
                 For j As Integer = 0 To 2
                     Dim d As Rectangle = Rectangle.FromLTRB(xd(i), yd(j), xd(i + 1), yd(j + 1))
                     If d.Width > 0 AndAlso d.Height > 0 AndAlso xs(i + 1) > xs(i) AndAlso ys(j + 1) > ys(j) Then
+                        ' Clipped to d: with a wrap mode, Mono paints a stretched slice past its destination.
+                        Dim kept As Drawing2D.GraphicsState = g.Save()
+                        g.SetClip(d, Drawing2D.CombineMode.Intersect)
                         g.DrawImage(img, d, xs(i), ys(j), xs(i + 1) - xs(i), ys(j + 1) - ys(j), GraphicsUnit.Pixel, a)
+                        g.Restore(kept)
                     End If
                 Next
             Next

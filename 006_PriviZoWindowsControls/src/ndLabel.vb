@@ -27,6 +27,7 @@ Public Class ndLabel
         End Get
         Set(ByVal value As Boolean)
             m_HideImage = value
+            If Me.AutoSize Then Me.Size = Me.PreferredSize
             Me.Invalidate()
         End Set
     End Property
@@ -38,6 +39,7 @@ Public Class ndLabel
         End Get
         Set(ByVal value As Image)
             m_imgIcon = value
+            If Me.AutoSize Then Me.Size = Me.PreferredSize
             Me.Invalidate()
         End Set
     End Property
@@ -63,6 +65,15 @@ Public Class ndLabel
             Me.Invalidate()
         End Set
     End Property
+
+    ''' <summary>
+    ''' The text's size, widened by the icon's width (and as high as the icon) when the icon shows.
+    ''' </summary>
+    Public Overrides Function GetPreferredSize(ByVal proposedSize As Size) As Size
+        Dim s As Size = MyBase.GetPreferredSize(proposedSize)
+        If m_imgIcon Is Nothing OrElse m_HideImage Then Return s
+        Return New Size(s.Width + m_imgIcon.Width, Math.Max(s.Height, m_imgIcon.Height))
+    End Function
 
     ''' <summary>
     ''' The icon unless ndHideImage, then the text at TextAlign beside it, over a grey copy one

@@ -85,10 +85,13 @@ Public Class ControlsTests
         c.ndUnCheckImage = Picture(Color.Black, Color.Red)
         c.ndSplit = "3,3,3,3"
         c.Size = New Size(100, 20)
+        c.BackColor = Color.White
         Assert.True(Same(Shown(c).GetPixel(10, 10), Color.Red))
         c.Checked = True
         Assert.True(Same(Shown(c).GetPixel(10, 10), Color.Lime))
         Assert.True(Same(Shown(c).GetPixel(1, 1), Color.Black))
+        ' The image stretched to the 20x20 box at the left paints nothing past it.
+        Assert.True(Same(Shown(c).GetPixel(20, 10), Color.White))
     End Sub
 
     <Fact>
@@ -158,6 +161,21 @@ Public Class ControlsTests
         Assert.Equal(0, Greys(Shown(l)))
         l.ndShadow = True
         Assert.True(Greys(Shown(l)) > 0)
+    End Sub
+
+    <Fact>
+    Public Sub NdLabelAutoSizeMakesRoomForItsIcon()
+        Using f As New Form()
+            Dim l As New ndLabel()
+            f.Controls.Add(l)
+            l.ndAutoSize = True
+            l.Text = "Right status"
+            Dim textOnly As Integer = l.Width
+            l.ndIconImage = New Bitmap(16, 16)
+            Assert.Equal(textOnly + 16, l.Width)
+            l.ndHideImage = True
+            Assert.Equal(textOnly, l.Width)
+        End Using
     End Sub
 
     ''' <summary>The pixels neither white nor tinted: the shadow's, not the red text's.</summary>
