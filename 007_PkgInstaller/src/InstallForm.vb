@@ -79,15 +79,15 @@ Public Class InstallForm
         Using key As RegistryKey = Registry.ClassesRoot.CreateSubKey(".pxl")
             key.SetValue("", PXL_PROGID)
         End Using
-        Using key As RegistryKey = Registry.ClassesRoot.CreateSubKey(PXL_PROGID)
+        Using key As RegistryKey = Registry.ClassesRoot.CreateSubKey(PXL_PROGID), icon As RegistryKey = key.CreateSubKey("DefaultIcon"), open As RegistryKey = key.CreateSubKey("shell\open\command")
             key.SetValue("", "Package file")
-            key.CreateSubKey("DefaultIcon").SetValue("", m_AppPath & ",0")
-            key.CreateSubKey("shell\open\command").SetValue("", command)
+            icon.SetValue("", m_AppPath & ",0")
+            open.SetValue("", command)
         End Using
-        Using key As RegistryKey = Registry.ClassesRoot.CreateSubKey(LINK_PROTOCOL)
+        Using key As RegistryKey = Registry.ClassesRoot.CreateSubKey(LINK_PROTOCOL), open As RegistryKey = key.CreateSubKey("shell\open\command")
             key.SetValue("", "URL:" & LINK_PROTOCOL & " Protocol")
             key.SetValue("URL Protocol", "")
-            key.CreateSubKey("shell\open\command").SetValue("", command)
+            open.SetValue("", command)
         End Using
         SHChangeNotify(SHCNE_ASSOCCHANGED, SHCNF_FLUSHNOWAIT, 0, 0)
         If showMessage Then

@@ -75,9 +75,8 @@ Friend Module PackageReader
                     Using input As Stream = zip.GetInputStream(entry), output As Stream = File.Create(target)
                         input.CopyTo(output)
                     End Using
-                    For Each item As XElement In XDocument.Load(target).Root.Element("dict").Elements("key")
-                        Dim value As XElement = TryCast(item.NextNode, XElement)
-                        If value IsNot Nothing AndAlso Not value.HasElements Then values(item.Value) = value.Value
+                    For Each item As KeyValuePair(Of String, NSObject) In CType(PropertyListParser.Parse(target), NSDictionary)
+                        If TypeOf item.Value Is NSString OrElse TypeOf item.Value Is NSNumber Then values(item.Key) = item.Value.ToString()
                     Next
                     Return
                 End If
@@ -86,7 +85,7 @@ Friend Module PackageReader
     End Sub
 
     ''' <summary>
-    ''' A .deb is an ar archive; its control.tar.gz holds the control file of "Field: value" lines.
+    ''' A .deb is an ar archive; its control.tar (plain, .gz or .xz) holds the control file of "Field: value" lines.
     ''' </summary>
     Private Sub ReadDebControl(ByVal pkgFile As String, ByVal folder As String, ByVal values As Dictionary(Of String, String))
         Using deb As FileStream = File.OpenRead(pkgFile)
@@ -95,8 +94,11 @@ Friend Module PackageReader
             While deb.Read(header, 0, 60) = 60
                 Dim name As String = Text.Encoding.ASCII.GetString(header, 0, 16).Trim().TrimEnd("/"c)
                 Dim size As Long = CLng(Text.Encoding.ASCII.GetString(header, 48, 10).Trim())
-                If name = "control.tar.gz" Then
-                    Using tar As New TarInputStream(New GZipInputStream(deb), Text.Encoding.UTF8)
+                If name.StartsWith("control.tar") Then
+                    Dim member As Stream = deb
+                    If name = "control.tar.gz" Then member = New GZipInputStream(deb)
+                    If name = "control.tar.xz" Then member = New XZStream(deb)
+                    Using tar As New TarInputStream(member, Text.Encoding.UTF8)
                         Dim entry As TarEntry = tar.GetNextEntry()
                         While entry IsNot Nothing
                             If entry.Name.TrimStart("."c, "/"c) = "control" Then

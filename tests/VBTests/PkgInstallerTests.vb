@@ -42,29 +42,43 @@ Public Class PkgInstallerTests
     End Function
 
     ''' <summary>
-    ''' A .pxl: a zip with its manifest plist at the root.
+    ''' A .pxl: a zip with its manifest plist at the root; an .ipa: the same manifest as a binary plist in Payload/Demo.app/Info.plist.
     ''' </summary>
-    Private Function MakePxl(ByVal name As String) As String
+    Private Function MakePxl(ByVal name As String, Optional ByVal binaryIpa As Boolean = False) As String
         Dim file As String = Path.Combine(m_dir, name)
-        Dim plist As String = "<?xml version=""1.0"" encoding=""UTF-8""?><plist version=""1.0""><dict>" &
+        Dim plist() As Byte = Text.Encoding.UTF8.GetBytes("<?xml version=""1.0"" encoding=""UTF-8""?><plist version=""1.0""><dict>" &
             "<key>CFBundleName</key><string>Demo Notes</string><key>CFBundleVersion</key><string>1.2.3</string>" &
-            "<key>CFBundleIdentifier</key><string>com.example.demonotes</string></dict></plist>"
+            "<key>CFBundleIdentifier</key><string>com.example.demonotes</string></dict></plist>")
+        Dim plistEntry As String = "Manifest.plist"
+        If binaryIpa Then
+            plist = BinaryPropertyListWriter.WriteToArray(PropertyListParser.Parse(plist))
+            plistEntry = "Payload/Demo.app/Info.plist"
+        End If
         Using zip As New ZipOutputStream(IO.File.Create(file))
-            For Each entry As KeyValuePair(Of String, String) In {New KeyValuePair(Of String, String)("Manifest.plist", plist), New KeyValuePair(Of String, String)("app/main", "binary")}
+            For Each entry As KeyValuePair(Of String, Byte()) In {New KeyValuePair(Of String, Byte())(plistEntry, plist), New KeyValuePair(Of String, Byte())("app/main", Text.Encoding.UTF8.GetBytes("binary"))}
                 zip.PutNextEntry(New ZipEntry(entry.Key))
-                Dim data() As Byte = Text.Encoding.UTF8.GetBytes(entry.Value)
-                zip.Write(data, 0, data.Length)
+                zip.Write(entry.Value, 0, entry.Value.Length)
             Next
         End Using
         Return file
     End Function
 
     ''' <summary>
-    ''' A .deb: an ar archive of debian-binary and control.tar.gz with its control file.
+    ''' A .deb: an ar archive of debian-binary and control.tar.gz with its control file; or one that dpkg-deb builds, with control.tar.xz.
     ''' </summary>
-    Private Function MakeDeb(ByVal name As String) As String
+    Private Function MakeDeb(ByVal name As String, Optional ByVal byDpkg As Boolean = False) As String
         Dim control() As Byte = Text.Encoding.UTF8.GetBytes("Package: com.example.tweak" & vbLf & "Name: Demo Tweak" & vbLf & "Version: 0.9-1" & vbLf &
-            "Description: Tweaks the demo." & vbLf & " More text." & vbLf)
+            "Architecture: all" & vbLf & "Description: Tweaks the demo." & vbLf & " More text." & vbLf)
+        Dim file As String = Path.Combine(m_dir, name)
+        If byDpkg Then
+            Dim folder As String = Path.Combine(m_dir, "pkg")
+            Directory.CreateDirectory(Path.Combine(folder, "DEBIAN"))
+            IO.File.WriteAllBytes(Path.Combine(folder, "DEBIAN", "control"), control)
+            Using run As Process = Process.Start(New ProcessStartInfo("dpkg-deb", "-Zxz -b """ & folder & """ """ & file & """") With {.UseShellExecute = False})
+                run.WaitForExit()
+            End Using
+            Return file
+        End If
         Dim tarGz As New MemoryStream()
         Using gz As New GZipOutputStream(tarGz), tar As New TarOutputStream(gz, Text.Encoding.UTF8)
             Dim entry As TarEntry = TarEntry.CreateTarEntry("./control")
@@ -73,7 +87,6 @@ Public Class PkgInstallerTests
             tar.Write(control, 0, control.Length)
             tar.CloseEntry()
         End Using
-        Dim file As String = Path.Combine(m_dir, name)
         Using deb As Stream = IO.File.Create(file)
             Dim write As Action(Of String, Byte()) =
                 Sub(member, data)
@@ -132,6 +145,24 @@ Public Class PkgInstallerTests
         Dim other As String = Path.Combine(m_dir, "plain.pxl")
         IO.File.WriteAllText(other, "not a zip")
         Assert.StartsWith("Name: plain" & vbCrLf & "Version: " & vbCrLf, PackageReader.ReadSoftInfo(other).ToString())
+    End Sub
+
+    <Fact>
+    Public Sub BinaryPlistIpa_IsReadByView()
+        Dim frmView As New PkgInfoForm(1, MakePxl("notes.ipa", True))
+        frmView.Show()
+        Assert.Contains("Name: Demo Notes", frmView.lbl_Info.Text)
+        Assert.Contains("Version: 1.2.3", frmView.lbl_Info.Text)
+        Assert.Contains("Identifier: com.example.demonotes", frmView.lbl_Info.Text)
+    End Sub
+
+    <Fact>
+    Public Sub DpkgDebWithXzControl_IsReadByInstallForm()
+        Dim frmInstall As New InstallForm(MakeDeb("tweak.deb", True))
+        frmInstall.Show()
+        Assert.Contains("Name: Demo Tweak", frmInstall.lbl_Info.Text)
+        Assert.Contains("Version: 0.9-1", frmInstall.lbl_Info.Text)
+        Assert.Contains("Identifier: com.example.tweak", frmInstall.lbl_Info.Text)
     End Sub
 
     ''' <summary>
