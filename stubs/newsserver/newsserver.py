@@ -6,11 +6,13 @@ cannot be had. Point the code's server names here with http_proxy=http://127.0.0
 
 DATA_FOLDER/channels.ini        the channel list that GetChannel.aspx returns
 DATA_FOLDER/news/<id>/          one channel's news: HTML files (and NdImages/) with NewsInfo.xml;
-                                LoadChannel.aspx answers one line for it, whose last field is the
-                                URL of a zip of that folder built on request (/rss/package/<id>.zip)
+                                LoadChannel.aspx answers one line for it when a file there is newer
+                                than the last update the client sends (else an empty body), whose last
+                                field is the URL of a zip of that folder built on request
+                                (/rss/package/<id>.zip)
 anything else                   served as a plain file of DATA_FOLDER (e.g. a user channel's feed)
 """
-import base64, io, os, sys, zipfile
+import base64, io, os, sys, time, zipfile
 from email.utils import formatdate
 from http.server import BaseHTTPRequestHandler, ThreadingHTTPServer
 from urllib.parse import urlsplit, parse_qs, unquote
@@ -24,6 +26,17 @@ def decode_info(info):
     if n > 2:
         info = info[n - n // 2:] + info[:n - n // 2]
     return base64.b64decode(info).decode('utf-16-le')
+
+
+def last_update(text):
+    """The client's last update, local time as DateTime.ToString() writes it here (invariant, en-US or
+    zh-CN culture), in whole seconds since the epoch; what does not parse is never."""
+    for form in ('%m/%d/%Y %H:%M:%S', '%m/%d/%Y %I:%M:%S %p', '%Y/%m/%d %H:%M:%S'):
+        try:
+            return time.mktime(time.strptime(text.strip(), form))
+        except (ValueError, OverflowError):
+            pass
+    return float('-inf')
 
 
 class Handler(BaseHTTPRequestHandler):
@@ -40,10 +53,13 @@ class Handler(BaseHTTPRequestHandler):
             fields = decode_info(info).split('*')   # 1*serial*hsID*280*channelId*lastModified
             cid = fields[4] if len(fields) > 4 else ''
             folder = os.path.join(DATA, 'news', cid)
+            mtimes = [os.path.getmtime(os.path.join(r, f)) for r, _, fs in os.walk(folder) for f in fs] if cid.isdigit() else []
+            since = last_update(fields[5] if len(fields) > 5 else '')
             body = ''
-            if cid.isdigit() and os.path.isdir(folder):
+            # The client's time has whole seconds: a file counts as newer from the next second on.
+            if any(int(m) > since for m in mtimes):
                 host = self.headers.get('Host') or url.netloc
-                stamp = formatdate(max((os.path.getmtime(os.path.join(r, f)) for r, _, fs in os.walk(folder) for f in fs), default=0))
+                stamp = formatdate(max(mtimes))
                 body = '%s`%s`%s`%d`http://%s/rss/package/%s.zip\r\n' % (
                     cid, 'news' + cid, stamp, len(os.listdir(folder)), host, cid)
             return self.send_bytes(body.encode('utf-8'), 'text/plain; charset=utf-8')

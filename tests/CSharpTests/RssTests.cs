@@ -213,6 +213,14 @@ public class RssTests : IDisposable
         Assert.True(File.Exists(StaticCheckClass.LocalNewsDic + "Suite\\Headlines\\" + story));
         // Had is on the phone without rss.db there: it enters the database as old news.
         Assert.Equal("Fresh;Had;Story;", Names(Rows(Folder.TempFolder + "rss.db")));
+
+        // Right after, no suite news is newer than the channel's last update (Blog's are not on the phone yet: it sits out).
+        feed.FullSite[1][0].IsChecked = false;
+        done.Reset();
+        feed.Download();
+        Assert.True(done.WaitOne(60000));
+        Assert.Equal(new[] { 0, 0, 1 }, counts);
+        Assert.Equal("Fresh;Had;Story;", Names(Rows(Folder.TempFolder + "rss.db")));
     }
 
     [Fact]
