@@ -21,6 +21,7 @@ namespace AutoUpdater2
     {
         private static Mutex _singleton;
         private static FileStream _singletonFile;
+        private const string SingletonName = "91pcsuite_2_0_updater";
         /// <summary>
         /// 应用程序的主入口点。
         /// </summary>
@@ -30,12 +31,12 @@ namespace AutoUpdater2
             bool ret = true;
             // The named mutex is held for the process lifetime through the static field, so a
             // second copy sees it already owned and quits.
-            _singleton = new Mutex(true, "91pcsuite_2_0_updater", out ret);
+            _singleton = new Mutex(true, SingletonName, out ret);
             // Under Mono a named mutex is seen only inside its own process; a lock held on a file
             // of the same name in the temp folder shows the first copy to a second one.
             try
             {
-                _singletonFile = new FileStream(Path.GetTempPath() + "91pcsuite_2_0_updater", FileMode.OpenOrCreate, FileAccess.ReadWrite, FileShare.ReadWrite);
+                _singletonFile = new FileStream(Path.GetTempPath() + SingletonName, FileMode.OpenOrCreate, FileAccess.ReadWrite, FileShare.ReadWrite);
                 _singletonFile.Lock(0, 1);
             }
             catch (IOException)
