@@ -58,6 +58,8 @@ namespace AutoUpdater2
         #region 其他默认界面操作
         private void MainForm_Load(object sender, EventArgs e)
         {
+            // Mono raises Load again each time the form's handle is rebuilt (ShowInTaskbar changes).
+            Load -= MainForm_Load;
             Assembly asm = Assembly.GetExecutingAssembly();
             // The release-notes page is an embedded resource named after the assembly.
             Stream htmlStream = asm.GetManifestResourceStream(asm.GetName().Name + ".UpdateInfo.htm");
