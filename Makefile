@@ -6,7 +6,7 @@ TESTS := tests/CSharpTests/bin/Release/net48/CSharpTests.dll tests/VBTests/bin/R
 # A registry of its own for the run (007 registers file types). Judged by the runner's results file: Mono may exit non-zero while shutting down after all tests ran.
 test: build
 	rm -f tests/results.xml
-	MONO_IOMAP=all TEMP=$${TEMP:-/tmp} MONO_REGISTRY_PATH=$$(mktemp -d) xvfb-run -a mono $(XUNIT) $(TESTS) -noappdomain -parallel none -xml tests/results.xml || true
+	MONO_IOMAP=all TEMP=$${TEMP:-/tmp} MONO_REGISTRY_PATH=$$(mktemp -d) xvfb-run -a -s "-screen 0 1024x768x24" mono $(XUNIT) $(TESTS) -noappdomain -parallel none -xml tests/results.xml || true
 	@test -f tests/results.xml || { echo "no test results"; exit 1; }
 	@grep -o '<assembly [^>]*' tests/results.xml | awk -F'"' '{ for (i = 1; i < NF; i += 2) { \
 	  if ($$i ~ / passed=$$/) p += $$(i+1); if ($$i ~ / (failed|errors)=$$/) f += $$(i+1) } } \

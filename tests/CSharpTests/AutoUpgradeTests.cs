@@ -132,6 +132,18 @@ namespace CSharpTests {
         }
 
         [Fact]
+        public void AutoUpgradeCheckRunWithAnEmptyUrlQuitsByItself() {
+            // "AutoUpgrade.exe check" in a copy of its folder: the check fails at once and the hidden window closes.
+            foreach (string file in Directory.GetFiles(Path.GetDirectoryName(typeof(Updater).Assembly.Location)))
+                File.Copy(file, _app + Path.GetFileName(file));
+            Write(_app + "Settings.ini", "[Upgrade]\r\nURL=\r\n");
+            using (Process run = Process.Start(new ProcessStartInfo("mono", "\"" + _app + "AutoUpgrade.exe\" check") { UseShellExecute = false })) {
+                Assert.True(run.WaitForExit(60000), "the updater did not quit");
+                Assert.Equal(0, run.ExitCode);
+            }
+        }
+
+        [Fact]
         public void AutoUpgradeDownloadWritesTheFileListAndTheZips() {
             Updater updater = CheckedUpdate();
             List<UpdateEventArgs> events = Download(updater);

@@ -73,9 +73,16 @@ namespace AutoUpdater2
         {
             // With the "check" argument the window stays hidden while checking. The process then
             // quits on its own if nothing is found or an error occurs.
-            // Mono raises Shown again when this handler shows the form; the check starts once.
+            // Mono raises Shown again when this handler shows the form; the check starts once, when the
+            // start-up's window events are handled: a check that fails at once closes the form.
             Shown -= MainForm_Shown;
             ShowForm(!CheckCmd("check"));
+            Application.Idle += StartCheck;
+        }
+
+        private void StartCheck(object sender, EventArgs e)
+        {
+            Application.Idle -= StartCheck;
             m_updater.CheckUpdate();
         }
 
