@@ -8,18 +8,14 @@ Public Module Folder
     Public ReadOnly MobileFolder As String = AppFolder & "Mobile\"
 
 
-    ''' <summary>
-    ''' Without an initializer these ReadOnly fields stay Nothing unless set during module
-    ''' initialization.
-    ''' </summary>
-    Public ReadOnly DownloadPkg As String
+    Public ReadOnly DownloadPkg As String = AppFolder & "DownloadPkg\"
     Public ReadOnly DataFolder As String = AppFolder & "Data\"
-    Public ReadOnly BackupFolder As String
-    Public ReadOnly ScreenSnapFolder As String
-    Public ReadOnly iPhoneIconsFolder As String
-    Public ReadOnly DefaultDownloadSavePath As String
+    Public ReadOnly BackupFolder As String = MobileFolder & "Backup\"
+    Public ReadOnly ScreenSnapFolder As String = MobileFolder & "ScreenSnap\"
+    Public ReadOnly iPhoneIconsFolder As String = MobileFolder & "iPhoneIcons\"
+    Public ReadOnly DefaultDownloadSavePath As String = AppFolder & "Download\"
 
-    Public ReadOnly PcSuiteFolder As String
+    Public ReadOnly PcSuiteFolder As String = IO.Path.GetTempPath() & "PC Suite\"
 
     Public ReadOnly TempFolder As String = AppFolder & "Temp\"
     Public ReadOnly UpdaterApp As String = AppFolder & "Update.exe"
