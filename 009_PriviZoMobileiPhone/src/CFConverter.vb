@@ -63,10 +63,11 @@ Public Class CFConverter
 	End Sub
 
 	''' <summary>
-	''' CoreFoundation reads the second argument as a CFNumberType code, not as a byte count.
+	''' CoreFoundation reads the second argument as a CFNumberType code, not as a byte count, and
+	''' value as the number's bytes in that type (BitConverter.GetBytes of an Integer or a Double).
 	''' </summary>
 	<DllImport("CoreFoundation.dll", CallingConvention:=CallingConvention.Cdecl, SetLastError:=True)> _
-	Friend Shared Function CFNumberCreate(ByVal allocator As IntPtr, ByVal size As Integer, ByRef value As Object) As IntPtr
+	Friend Shared Function CFNumberCreate(ByVal allocator As IntPtr, ByVal size As Integer, <MarshalAs(UnmanagedType.LPArray)> ByVal value As Byte()) As IntPtr
 	End Function
 
 	<DllImport("CoreFoundation.dll", CallingConvention:=CallingConvention.Cdecl, SetLastError:=True)> _
@@ -88,11 +89,11 @@ Public Class CFConverter
 	''' <summary>
 	''' GetProcAddress accepts only ANSI names, which matches VB's default ANSI string marshalling.
 	''' </summary>
-	<DllImport("kernel32.dll", CallingConvention:=CallingConvention.Cdecl, SetLastError:=True)> _
+	<DllImport("kernel32.dll", CallingConvention:=CallingConvention.StdCall, SetLastError:=True)> _
 	Private Shared Function GetProcAddress(ByVal hModule As IntPtr, ByVal procName As String) As IntPtr
 	End Function
 
-	<DllImport("kernel32.dll", CallingConvention:=CallingConvention.Cdecl, SetLastError:=True)> _
+	<DllImport("kernel32.dll", CallingConvention:=CallingConvention.StdCall, SetLastError:=True)> _
 	Private Shared Function LoadLibrary(ByVal lpszLib As String) As IntPtr
 	End Function
 
@@ -219,7 +220,7 @@ Public Class CFConverter
 	End Function
 
 	<DllImport("CoreFoundation.dll", CallingConvention:=CallingConvention.Cdecl, SetLastError:=True)> _
-	Public Shared Function CFAbsoluteTimeGetGregorianDate(ByVal tick As Double, ByVal cfTimezone As IntPtr) As IntPtr
+	Private Shared Function CFAbsoluteTimeGetGregorianDate(ByVal tick As Double, ByVal cfTimezone As IntPtr) As CFGregorianDate
 	End Function
 
 	<DllImport("CoreFoundation.dll", CallingConvention:=CallingConvention.Cdecl, SetLastError:=True)> _
@@ -227,7 +228,7 @@ Public Class CFConverter
 	End Function
 
 	<DllImport("CoreFoundation.dll", CallingConvention:=CallingConvention.Cdecl, SetLastError:=True)> _
-	Public Shared Function CFDataGetBytePtr(ByVal cfdata As IntPtr) As Byte()
+	Public Shared Function CFDataGetBytePtr(ByVal cfdata As IntPtr) As IntPtr
 	End Function
 
 	<DllImport("CoreFoundation.dll", CallingConvention:=CallingConvention.Cdecl, SetLastError:=True)> _
