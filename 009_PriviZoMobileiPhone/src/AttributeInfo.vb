@@ -26,6 +26,10 @@ Public Class AttributeInfo
 	End Property
 
 	Public ReadOnly Property Attribute As String
+		Get
+			Return m_Attribute
+		End Get
+	End Property
 
 	''' <summary>
 	''' Field initializers run before the constructor body wherever the field is declared. So

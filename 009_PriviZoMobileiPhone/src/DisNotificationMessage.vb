@@ -54,6 +54,10 @@ Public Class DisNotificationMessage
     End Property
 
     Public ReadOnly Property RemoteIP As String
+        Get
+            Return m_RemoteIP
+        End Get
+    End Property
 
 
 End Class

@@ -41,6 +41,10 @@ Public Class NotificationMessage
     End Property
 
     Public ReadOnly Property RemoteIP As String
+        Get
+            Return m_RemoteIP
+        End Get
+    End Property
 
 
 End Class

@@ -32,6 +32,13 @@ Public Class PhotoParameter
 	End Property
 
 	Public Property Recursion As Boolean
+		Get
+			Return m_Recursion
+		End Get
+		Set(ByVal value As Boolean)
+			m_Recursion = value
+		End Set
+	End Property
 
 End Class
 
@@ -83,8 +90,16 @@ Public Class PhotoInfo
 	End Property
 
 	Public ReadOnly Property FileSize As String
+		Get
+			Return m_FileSize
+		End Get
+	End Property
 
 	Public ReadOnly Property ImageSize As String
+		Get
+			Return m_ImageSize
+		End Get
+	End Property
 
 	''' <summary>
 	''' Every overload funnels into the six-argument constructor. An omitted size becomes 0, an

@@ -13,15 +13,14 @@ Public Class iPhoneFileInfo
 	Private Shared path_separators As Char() = New Char() {IO.Path.DirectorySeparatorChar, IO.Path.AltDirectorySeparatorChar}
 
 	''' <summary>
-	''' If GetFileName throws, for example on characters Windows paths forbid, the error is
-	''' swallowed. m_name and m_infos then stay Nothing, and a later AddInfo throws
-	''' NullReferenceException.
+	''' The name is what follows the last separator, with no check of the characters: a phone's
+	''' file name may hold characters that Windows paths forbid.
 	''' </summary>
 	Public Sub New(ByVal path As String)
 		Try
 			Me.m_path = path
-			' On Windows GetFileName splits on both '/' and '\', so "/DCIM/a.jpg" gives "a.jpg".
-			Me.m_name = IO.Path.GetFileName(path)
+			' On Windows both '/' and '\' separate, so "/DCIM/a.jpg" gives "a.jpg".
+			Me.m_name = path.Substring(path.LastIndexOfAny(path_separators) + 1)
 			Me.m_infos = New Dictionary(Of String, String)
 		Catch
 

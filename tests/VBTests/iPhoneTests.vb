@@ -29,10 +29,15 @@ Public Class iPhoneTests
         MakePhone()
         Dim phone As New iPhoneInterface()
         Dim connects As Integer = 0
-        AddHandler phone.ConnectEvent, Sub(s, e) connects += 1
+        Dim remoteIP As String = Nothing
+        AddHandler phone.ConnectEvent, Sub(s, e)
+                                           connects += 1
+                                           remoteIP = e.RemoteIP
+                                       End Sub
         phone.ConnectMode = ConnectMode.USB
         Assert.True(phone.IsConnected)
         Assert.Equal(1, connects)
+        Assert.Equal("", remoteIP)
         Assert.Equal("88012TEST", phone.Serial)
         Assert.Equal(312, phone.VersionNumber)
         Assert.Equal("Test phone", phone.PhoneName)
@@ -50,9 +55,14 @@ Public Class iPhoneTests
         Dim root As String = MakePhone()
         Dim phone As iPhoneInterface = Connect()
         Dim unplugged As New ManualResetEvent(False)
-        AddHandler phone.ConnectStateNotify, Sub(s, e) unplugged.Set()
+        Dim remoteIP As String = Nothing
+        AddHandler phone.ConnectStateNotify, Sub(s, e)
+                                                 remoteIP = e.RemoteIP
+                                                 unplugged.Set()
+                                             End Sub
         Directory.Delete(root, True)
         Assert.True(unplugged.WaitOne(5000))
+        Assert.Equal("", remoteIP)
         Assert.False(phone.IsConnected)
     End Sub
 
@@ -85,12 +95,21 @@ Public Class iPhoneTests
         Directory.CreateDirectory(Path.Combine(root, "News/Site/Channel/images"))
         File.WriteAllText(Path.Combine(root, "News/Site/Channel/a.html"), "a")
         Dim events As New List(Of String)
-        AddHandler phone.DirectoryOrFileDeleting, Sub(s, e) events.Add("deleting " & e.FullPath & " " & phone.Exists(e.FullPath))
-        AddHandler phone.DirectoryOrFileDeleted, Sub(s, e) events.Add("deleted " & e.FullPath & " " & e.Success)
+        AddHandler phone.DirectoryOrFileDeleting, Sub(s, e) events.Add("deleting " & e.FileName & " " & phone.Exists(e.FullPath) & " " & e.IsDir)
+        AddHandler phone.DirectoryOrFileDeleted, Sub(s, e) events.Add("deleted " & e.FullPath & " " & e.Success & " " & e.FileName)
         Assert.True(phone.DeleteDirectory("/News/Site", True))
         Assert.False(Directory.Exists(Path.Combine(root, "News/Site")))
-        Assert.Equal("deleting /News/Site True", events.First())
-        Assert.Equal("deleted /News/Site True", events.Last())
+        Assert.Equal("deleting /News/Site True True", events.First())
+        Assert.Equal("deleted /News/Site True /News/Site", events.Last())
+    End Sub
+
+    <Fact>
+    Public Sub PhotoAndAppInfosKeepWhatTheyAreGiven()
+        Dim photo As New PhotoInfo("/DCIM/a.jpg", 1234, Date.Now, "640x480")
+        Assert.Equal("1234", photo.FileSize)
+        Assert.Equal("640x480", photo.ImageSize)
+        Assert.True(New PhotoParameter("/DCIM", True).Recursion)
+        Assert.Equal("0755", New AttributeInfo("/Applications/a.app", "mobile", "0755").Attribute)
     End Sub
 
     <Fact>
