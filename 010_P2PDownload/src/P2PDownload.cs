@@ -260,6 +260,8 @@ namespace P2PDownload {
         public void DisposeP2p() {
             Stopwatch watch = new Stopwatch();
             watch.Start();
+            // Cleared first, so that the stops below start no queued task.
+            P2PDownload._init = false;
             try {
                 // Only tasks in the Downloading state are stopped. Exceptions are swallowed so
                 // that the native library is still ended.
@@ -276,8 +278,8 @@ namespace P2PDownload {
             }
             if (this._msg != null) {
                 this._msg.Close();
+                this._msg = null;
             }
-            P2PDownload._init = false;
             double total = watch.ElapsedMilliseconds / 1000.0d;
             watch.Stop();
             Logger.Instance.Log(string.Format("释放p2p，耗时:{0}", total), true);
@@ -320,6 +322,7 @@ namespace P2PDownload {
                 // The order is stop, then stop seeding, then delete, so the native side releases
                 // the file before deletion is tried.
                 this.Stop(id);
+                this._p2pList.Remove(id);
 
                 this.StopSeed(info);
                 this.DeleteFile(info);
@@ -501,11 +504,12 @@ namespace P2PDownload {
             bool ret = this.DoCheckResult(result, out errorMsg);
             if (ret) {
                 if (Logger.IsLog) {
-                    int speed = 0, totalByte = 0;
+                    int speed = 0;
+                    long totalByte = 0;
                     TimeSpan tp = DateTime.Now - info.StartTime;
                     if (File.Exists(info.SavePath)) {
                         FileInfo fileInfo = new FileInfo(info.SavePath);
-                        totalByte = Convert.ToInt32(fileInfo.Length);//p2p下载与http下载方式file.length存在0.81的比率问题
+                        totalByte = fileInfo.Length;//p2p下载与http下载方式file.length存在0.81的比率问题
                         if (tp.TotalSeconds > 0) speed = (int)(fileInfo.Length / 1024 / tp.TotalSeconds);
                     }
                     string logText =
@@ -561,7 +565,7 @@ namespace P2PDownload {
 
         /// <summary>
         /// Picks the queued task with the lowest Priority value. On ties the first one enumerated
-        /// wins. It starts that task only if a slot is free.
+        /// wins. It starts that task only if a slot is free and P2P is initialised.
         /// </summary>
         private void DoAssignP2pList() {
             int count = 0;
@@ -575,7 +579,7 @@ namespace P2PDownload {
                         nextInfo = item.Value;
                 }
             }
-            if (count < this._maxListCount && nextInfo != null)
+            if (count < this._maxListCount && nextInfo != null && P2PDownload._init)
                 this.DoDownload(nextInfo);
         }
 
@@ -658,11 +662,11 @@ namespace P2PDownload {
         }
 
         private int DoP2pDown(P2pTaskInfo info) {
-            // An existing file at the save path has seeding stopped and is queued for background
-            // deletion before the new download starts.
+            // An existing file at the save path has seeding stopped and is deleted before the new
+            // download starts.
             if (File.Exists(info.SavePath)) {
                 this.StopSeed(info);
-                this.DeleteFile(info);
+                try { File.Delete(info.SavePath); } catch { }
             }
 
             if (Logger.IsLog) {

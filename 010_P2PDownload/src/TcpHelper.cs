@@ -131,9 +131,6 @@ namespace P2PDownload {
             //获取实际的数据
             bufferPtr = Marshal.AllocHGlobal(bufferSize);
             int structSize = Marshal.SizeOf(typeof(MIB_TCPROW));
-            // The row count comes from the buffer size, less the 4-byte entry count. Example: 64
-            // bytes gives (64 - 4) / 20 = 3 rows.
-            int tcpCount = (int)Math.Ceiling((double)(bufferSize - sizeof(Int32)) / (double)structSize);
 
             // A nonzero return means the second call failed, so the buffer is freed and an empty
             // table is returned.
@@ -142,6 +139,8 @@ namespace P2PDownload {
                 return tcpTab;
             }
 
+            // The row count is the table's leading dwNumEntries: the buffer may hold more room.
+            int tcpCount = Marshal.ReadInt32(bufferPtr);
             tcpTab.TcpTables = new MIB_TCPROW[tcpCount];
 
             for (int i = 0; i < tcpCount; i++) {
@@ -178,8 +177,8 @@ namespace P2PDownload {
                 if (bufferSize == 0) return false;
                 bufferPtr = Marshal.AllocHGlobal((int)bufferSize);
                 int structSize = Marshal.SizeOf(typeof(MIB_TCPROW));
-                int tcpCount = (int)Math.Ceiling((double)(bufferSize - sizeof(Int32)) / (double)structSize);
                 if (GetTcpTable(bufferPtr, ref bufferSize, false) != 0) return false;
+                int tcpCount = Marshal.ReadInt32(bufferPtr);
                 for (int i = 0; i < tcpCount; i++) {
                     IntPtr p = new IntPtr((long)bufferPtr + 4 + i * structSize);
                     MIB_TCPROW row = new MIB_TCPROW();

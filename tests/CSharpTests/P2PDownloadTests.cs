@@ -156,6 +156,8 @@ namespace CSharpTests {
             DownloadProgressEventArgs done = Assert.Single(events);
             Assert.Equal(100, done.Per);
             Assert.Equal(10, done.FileSize);
+            p2p.DownFile(sync, false); // again, onto the file it left: the old one goes, the new one stays
+            Assert.False(Pump(() => !File.Exists(sync.SavePath), 1000));
 
             P2pTaskInfo async = Task("async", null);
             int asyncId = p2p.DownFile(async);
@@ -163,6 +165,17 @@ namespace CSharpTests {
             Assert.Same(async, p2p.P2pList[asyncId]);
             Assert.True(Pump(() => async.State == DownloaderState.Finished));
             Assert.Equal("file /async", File.ReadAllText(async.SavePath));
+
+            // A finished file of 2 GB, with logging on: its completion is still handled.
+            P2pTaskInfo big = Task("big", null);
+            Logger.IsLog = true;
+            try {
+                p2p.DownFile(big);
+                Assert.True(SpinWait.SpinUntil(() => File.Exists(big.SavePath), 15000));
+                using (FileStream f = File.OpenWrite(big.SavePath)) f.SetLength(1L << 31);
+                Assert.True(Pump(() => big.State == DownloaderState.Finished));
+            }
+            finally { Logger.IsLog = false; }
         }
 
         [Fact]
@@ -180,6 +193,10 @@ namespace CSharpTests {
             Assert.Equal(DownloaderState.NeedToPrepare, low.State);
             Assert.Equal(DownloaderState.NeedToPrepare, high.State);
             Assert.Equal(2, queued.Count);
+            P2pTaskInfo gone = Task("gone", null);
+            int goneId = p2p.DownFile(gone);
+            Assert.True(p2p.Delete(goneId));
+            Assert.False(p2p.P2pList.ContainsKey(goneId));
             Pump(() => false, 500);
             Assert.Equal(3, RequestCount(null));
 
@@ -188,6 +205,7 @@ namespace CSharpTests {
             lock (_server.Requests) Assert.Equal(new[] { "/high", "/low" }, _server.Requests.Skip(3));
             _server.Gate.Release(2);
             Assert.True(Pump(() => held.All(i => i.State == DownloaderState.Finished)));
+            Assert.Equal(0, RequestCount("/gone"));
         }
 
         [Fact]
@@ -212,15 +230,22 @@ namespace CSharpTests {
             Assert.False(p2p.Stop(id + 100));
 
             p2p.DownFile(other);
-            Assert.True(Pump(() => RequestCount("/hold/dispose") == 1));
+            p2p.DownFile(Task("hold/a", null));
+            p2p.DownFile(Task("hold/b", null));
+            P2pTaskInfo queued = Task("queued", null);
+            p2p.DownFile(queued);
+            Assert.True(Pump(() => RequestCount(null) == 4));
             p2p.DisposeP2p();
             Assert.Equal(DownloaderState.Paused, other.State);
+            Assert.Equal(DownloaderState.NeedToPrepare, queued.State);
             Assert.False(File.Exists(info.SavePath) || File.Exists(other.SavePath));
 
             Assert.True(p2p.InitP2p());
+            Assert.Contains(Application.OpenForms.Cast<Form>(), f => f is DownloadMsg); // a new message window
             _server.Gate.Release(100);
             Assert.Equal(id, p2p.DownFile(id));
             Assert.True(Pump(() => info.State == DownloaderState.Finished));
+            Assert.True(Pump(() => queued.State == DownloaderState.Finished)); // the queue goes on after InitP2p
             Assert.True(File.Exists(info.SavePath));
             Assert.True(p2p.Delete(id));
             Assert.True(Pump(() => !File.Exists(info.SavePath)));
