@@ -294,9 +294,10 @@ Public Class ndButton
                 Me.Image = Me.Image '重绘按钮  
             End If
             ' Clears the text on the previous ToolTip so it stops appearing over this control
-            ' once the new one takes over.
+            ' once the new one takes over, and releases it with its window.
             If Not m_ToolTipControl Is Nothing Then 
                 m_ToolTipControl.SetToolTip(Me, "")
+                m_ToolTipControl.Dispose()
             End If
             ' A new ToolTip is created on every set, even when the text has not changed.
             m_ToolTipControl = New ToolTip

@@ -65,6 +65,7 @@ Public Class ndRadioButton
             m_ToolTip = value
             If Not m_ToolTipControl Is Nothing Then
                 m_ToolTipControl.SetToolTip(Me, "")
+                m_ToolTipControl.Dispose()
             End If
             m_ToolTipControl = New ToolTip
             m_ToolTipControl.SetToolTip(Me, value)

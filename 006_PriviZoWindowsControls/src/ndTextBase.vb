@@ -379,7 +379,18 @@ Public Class ndTextBase
     End Set
   End Property
 
+  ''' <summary>
+  ''' The menu goes to the control and to m_TextBox, which covers most of it.
+  ''' </summary>
   Public Overrides Property ContextMenu() As System.Windows.Forms.ContextMenu
+    Get
+      Return MyBase.ContextMenu
+    End Get
+    Set(ByVal Value As System.Windows.Forms.ContextMenu)
+      MyBase.ContextMenu = Value
+      m_TextBox.ContextMenu = Value
+    End Set
+  End Property
 
   <Category("Appearance"), DefaultValue(ScrollBars.None)>
   Public WriteOnly Property ScrollBars() As ScrollBars

@@ -36,6 +36,15 @@ Public Class ControlsTests
         Return CType(c.Controls.Find(name, True)(0), T)
     End Function
 
+    ''' <summary>Sets the control's ndToolTip twice; True when the first ToolTip was released.</summary>
+    Private Shared Function ReleasesOldToolTip(ByVal c As Object) As Boolean
+        c.ndToolTip = "first"
+        Dim released As Boolean = False
+        AddHandler CType(c.GetType().GetField("m_ToolTipControl", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(c), ToolTip).Disposed, Sub() released = True
+        c.ndToolTip = "second"
+        Return released
+    End Function
+
     <Fact>
     Public Sub NdButtonShowsEachStateStretchedBySplitAndClicks()
         Using f As New Form()
@@ -69,6 +78,7 @@ Public Class ControlsTests
                 If shows().GetPixel(x, 10).R > 200 AndAlso shows().GetPixel(x, 10).G > 200 Then white += 1
             Next
             Assert.True(white > 0)
+            Assert.True(ReleasesOldToolTip(b))
             ' ndAutoSize set first, as the designer writes it: the button takes its picture's size.
             Dim sized As New ndButton()
             sized.ndAutoSize = True
@@ -144,6 +154,7 @@ Public Class ControlsTests
         Next
         Assert.True(red > 0)
         Assert.Equal(0, before)
+        Assert.True(ReleasesOldToolTip(r))
     End Sub
 
     <Fact>
@@ -225,10 +236,16 @@ Public Class ControlsTests
         Assert.Equal("button2", t.ndClickButton)
         Inner(Of Button)(t, "m_ButtonMore").PerformClick()
         Assert.Equal(1, more)
-        ' Button1 without an image of its own shows the library's NDDate picture.
+        ' Button1 without an image of its own shows the library's NDDate picture; a custom image shows on its button.
         t.ndButton1 = True
+        t.ndButtonImg2 = Picture(Color.Black, Color.Red)
         t.Height = 30
         Assert.NotNull(Inner(Of Button)(t, "m_Button1").Image)
+        Assert.Same(t.ndButtonImg2, Inner(Of Button)(t, "m_Button2").Image)
+        ' A context menu given to the control is the one its text box shows.
+        Dim menu As New ContextMenu()
+        t.ContextMenu = menu
+        Assert.Same(menu, Inner(Of TextBox)(t, "m_TextBox").ContextMenu)
         ' The border: one frame in ndBRColor1, and for Fixed3D a second one inside in ndBRColor2.
         Assert.True(Same(Shown(t).GetPixel(0, 10), Color.RoyalBlue))
         Assert.False(Same(Shown(t).GetPixel(1, 10), Color.Orange))
