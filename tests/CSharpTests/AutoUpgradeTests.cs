@@ -4,9 +4,13 @@ using System.Diagnostics;
 using System.IO;
 using System.Linq;
 using System.Net.Sockets;
+using System.Reflection;
 using System.Runtime.InteropServices;
+using System.Security.Cryptography;
 using System.Threading;
+using System.Windows.Forms;
 using AutoUpdater2;
+using ICSharpCode.SharpZipLib.Zip;
 using Xunit;
 
 namespace CSharpTests {
@@ -24,12 +28,14 @@ namespace CSharpTests {
         private readonly string[] _args = Environment.GetCommandLineArgs();
         private readonly string _temp = Environment.GetEnvironmentVariable("TEMP");
         private readonly string _root = Path.Combine(Path.GetTempPath(), "AutoUpgradeTests" + Guid.NewGuid().ToString("N"));
-        private readonly string _app, _new;
+        private readonly string _app, _new, _opt;
+        private readonly DateTime _started = DateTime.UtcNow;
         private Process _server;
 
         public AutoUpgradeTests() {
             _app = Directory.CreateDirectory(Path.Combine(_root, "app")).FullName + "/";
             _new = Directory.CreateDirectory(Path.Combine(_root, "new")).FullName + "/";
+            _opt = Path.Combine(_root, "opt") + "/";
             mono_runtime_set_main_args(1, new[] { _app + "AutoUpgrade.exe" });
             Environment.SetEnvironmentVariable("TEMP", Directory.CreateDirectory(Path.Combine(_root, "temp")).FullName);
             FolderUtility.CheckFolder();
@@ -47,13 +53,13 @@ namespace CSharpTests {
             File.WriteAllText(path, text);
         }
 
-        /// <summary>Publishes the folder "new" as a site, serves it and points Settings.ini at it.</summary>
+        /// <summary>Publishes the folder "new" (and "opt", if there is one, as optional files) as a site, serves it and points Settings.ini at it.</summary>
         private void Publish() {
             string dir = typeof(AutoUpgradeTests).Assembly.Location, script;
             while (!File.Exists(script = Path.Combine(dir, "stubs/updateserver/publish.py"))) dir = Path.GetDirectoryName(dir);
             int port = P2PDownloadTests.FreePort();
             string site = Path.Combine(_root, "site"), url = "http://127.0.0.1:" + port + "/";
-            Process.Start(new ProcessStartInfo("python3", string.Format("\"{0}\" \"{1}\" \"{2}\" {3} --history \"修复若干问题\"", script, _new, site, url)) { UseShellExecute = false }).WaitForExit();
+            Process.Start(new ProcessStartInfo("python3", string.Format("\"{0}\" \"{1}\" \"{2}\" {3} --history \"修复若干问题\"{4}", script, _new, site, url, Directory.Exists(_opt) ? " --opt \"" + _opt + "\"" : "")) { UseShellExecute = false }).WaitForExit();
             _server = Process.Start(new ProcessStartInfo("python3", string.Format("-m http.server {0} --bind 127.0.0.1 --directory \"{1}\"", port, site)) { UseShellExecute = false, RedirectStandardError = true, RedirectStandardOutput = true });
             for (int i = 0; i < 100; i++) {
                 try { new TcpClient("127.0.0.1", port).Close(); break; }
@@ -73,6 +79,20 @@ namespace CSharpTests {
             start();
             Assert.True(done.WaitOne(60000), "the updater's step did not end");
             return events;
+        }
+
+        /// <summary>Asserts that no release notes downloaded since the test began are still held open.</summary>
+        private void AssertHistoryClosed() {
+            foreach (string f in Directory.GetFiles(Path.GetTempPath(), "tmp*.tmp"))
+                if (File.GetLastWriteTimeUtc(f) >= _started && File.ReadAllText(f) == "修复若干问题")
+                    new FileStream(f, FileMode.Open, FileAccess.ReadWrite, FileShare.None).Dispose();
+        }
+
+        /// <summary>Gives a downloaded package the content, and the file list its ZipHash.</summary>
+        private void Repack(string section, string zip, byte[] content) {
+            File.WriteAllBytes(_app + "Updater/" + zip, content);
+            using (MD5 md5 = MD5.Create())
+                IniClass.SetIniSectionKey(section, "ZipHash", Convert.ToBase64String(md5.ComputeHash(content)), FolderUtility.UpdateFileList);
         }
 
         private static List<UpdateEventArgs> Check(Updater u) { return Step(u, u.CheckUpdate, EVENT_TYPE.CHECK_FINISHED); }
@@ -99,6 +119,7 @@ namespace CSharpTests {
             Assert.Equal(0, updater.OptionalCount);
             Assert.Equal("1.0.0.0", updater.NewVer);
             Assert.Equal("修复若干问题", updater.History);
+            AssertHistoryClosed();
         }
 
         [Fact]
@@ -144,6 +165,34 @@ namespace CSharpTests {
         }
 
         [Fact]
+        public void AutoUpgradeCancelWithTheOptionalFilesUntickedQuits() {
+            // Only optional files are found; the user leaves them unticked and cancels.
+            Write(_app + "old.txt", "old");
+            Write(_opt + "old.txt", "new");
+            Publish();
+            MainForm form = new MainForm();
+            Control cancel = form.Controls.Find("btnCancel", true)[0], tip = form.Controls.Find("lblTip", true)[0];
+            string found = null;
+            bool closed = false;
+            int ticks = 0;
+            System.Windows.Forms.Timer timer = new System.Windows.Forms.Timer { Interval = 100 };
+            timer.Tick += (s, e) => {
+                if (++ticks > 600) Application.ExitThread();
+                if (!cancel.Enabled) return;
+                timer.Stop();
+                found = tip.Text;
+                typeof(Control).GetMethod("OnClick", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(cancel, new object[] { EventArgs.Empty });
+                closed = form.IsDisposed;
+            };
+            timer.Start();
+            Application.Run(form);
+            Assert.StartsWith("发现助手新版本", found);
+            Assert.True(closed, "the updater went on to the tray instead of quitting");
+            Assert.False(File.Exists(FolderUtility.UpdateFileList));
+            AssertHistoryClosed();
+        }
+
+        [Fact]
         public void AutoUpgradeDownloadWritesTheFileListAndTheZips() {
             Updater updater = CheckedUpdate();
             List<UpdateEventArgs> events = Download(updater);
@@ -175,6 +224,47 @@ namespace CSharpTests {
         }
 
         [Fact]
+        public void AutoUpgradeInstallPutsAnEntryOfASubfolderThere() {
+            Updater updater = CheckedUpdate();
+            Download(updater);
+            MemoryStream zip = new MemoryStream();
+            using (ZipOutputStream z = new ZipOutputStream(zip)) {
+                z.PutNextEntry(new ZipEntry("Sub/old.txt"));
+                z.Write(new byte[] { (byte)'s' }, 0, 1);
+            }
+            Repack("old.txt", "old.txt.zip", zip.ToArray());
+            Assert.Equal(EVENT_TYPE.UPGRADE_FINISHED, Install(updater).Last().Type);
+            Assert.Equal("s", File.ReadAllText(_app + "Sub/old.txt"));
+        }
+
+        [Fact]
+        public void AutoUpgradeInstallOfABrokenPackageFailsAndKeepsIt() {
+            Updater updater = CheckedUpdate();
+            Download(updater);
+            Repack("old.txt", "old.txt.zip", File.ReadAllBytes(_app + "Updater/old.txt.zip").Take(40).ToArray());
+            UpdateEventArgs last = Install(updater).Last();
+            Assert.Equal(EVENT_TYPE.ERROR, last.Type);
+            Assert.EndsWith("old.txt 写入失败", last.ToString());
+            // The package and the file written from it are closed, and the next try gets going.
+            new FileStream(_app + "Updater/old.txt.zip", FileMode.Open, FileAccess.ReadWrite, FileShare.None).Dispose();
+            new FileStream(_app + "old.txt", FileMode.Open, FileAccess.ReadWrite, FileShare.None).Dispose();
+            Assert.Equal(EVENT_TYPE.ERROR, Install(updater).Last().Type);
+        }
+
+        [Fact]
+        public void AutoUpgradeInstallRefusesAReadOnlyHiddenFile() {
+            Write(_app + ".cfg", "old");
+            File.SetAttributes(_app + ".cfg", FileAttributes.ReadOnly);
+            Write(_new + ".cfg", "new");
+            Updater updater = CheckedUpdate();
+            Download(updater);
+            UpdateEventArgs last = Install(updater).Last();
+            Assert.Equal(EVENT_TYPE.ERROR, last.Type);
+            Assert.EndsWith(".cfg 不可写入", last.ToString());
+            Assert.Equal("old", File.ReadAllText(_app + ".cfg"));
+        }
+
+        [Fact]
         public void AutoUpgradeInstallRefusesAPackageWithAWrongZipHash() {
             Updater updater = CheckedUpdate();
             Download(updater);
@@ -202,6 +292,9 @@ namespace CSharpTests {
             string sections = IniClass.GetIniAllSection(FolderUtility.UpdateFileList);
             Assert.DoesNotContain("AutoUpgrade.exe", sections);
             Assert.Contains("old.txt", sections);
+            // The same updater then installs the rest.
+            Assert.Equal(EVENT_TYPE.UPGRADE_FINISHED, Install(updater).Last().Type);
+            Assert.Equal("new", File.ReadAllText(_app + "old.txt"));
         }
 
         [Fact]

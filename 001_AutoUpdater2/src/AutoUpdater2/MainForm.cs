@@ -277,7 +277,7 @@ namespace AutoUpdater2
 
         private void btnCancel_Click(object sender, EventArgs e)
         {
-            if (m_updater.MustCount < 0 && !m_updater.NeedInstallOpt)
+            if (m_updater.MustCount <= 0 && !m_updater.NeedInstallOpt)
                 m_bCanClose = true;
             // Without m_bCanClose, FormClosing decides from the mode whether this hides to the
             // tray or is refused.

@@ -261,6 +261,7 @@ namespace AutoUpdater2
                     {
                         oRead = new StreamReader(strHistoryTxt, Encoding.Default);
                         this.m_strHistory = oRead.ReadToEnd();
+                        oRead.Close();
                     }
                     if (this.m_strHistory == null || this.m_strHistory.Length == 0)
                     {
@@ -286,6 +287,7 @@ namespace AutoUpdater2
                     {
                         oRead = new StreamReader(strHistoryTxt, Encoding.Default);
                         this.m_strOptHistory = oRead.ReadToEnd();
+                        oRead.Close();
                     }
                     if (this.m_strOptHistory == null || this.m_strOptHistory.Length == 0)
                     {
@@ -332,6 +334,7 @@ namespace AutoUpdater2
             }
             if (this.UpdateMyself())
             {
+                Monitor.Exit(this.objLock);
                 if (this.UpdateEvent != null)
                 {
                     this.UpdateEvent.Invoke(this, new UpdateEventArgs(EVENT_TYPE.SELF_UPGRADE));
@@ -344,12 +347,21 @@ namespace AutoUpdater2
                 string strDst = FolderUtility.AppFolder + info.strPath + info.strFileName;
                 if (strDst.ToLower().EndsWith("settings.ini"))
                 {
-                    this.unzip(strZipPath, FolderUtility.TempFolder);
+                    if (!this.unzip(strZipPath, FolderUtility.TempFolder))
+                    {
+                        Monitor.Exit(this.objLock);
+                        if (this.UpdateEvent != null)
+                        {
+                            this.UpdateEvent.Invoke(this, new UpdateEventArgs(EVENT_TYPE.ERROR, string.Format("目标文件 {0} 写入失败", strDst)));
+                        }
+                        return;
+                    }
                     IniClass.SetIniSectionKey("Upgrade", "URL",
                         IniClass.GetIniSectionKey("Upgrade", "URL", FolderUtility.TempFolder + @"settings.ini"), strDst);
                 }
                 else if (!this.UnzipAndDelSrc(strZipPath, strDst))
                 {
+                    Monitor.Exit(this.objLock);
                     return;
                 }
                 nIndex++;
@@ -555,9 +567,8 @@ namespace AutoUpdater2
             if (File.Exists(strDst))
             {
                 FileInfo fInfoOld = new FileInfo(strDst);
-                if (fInfoOld.Attributes == FileAttributes.ReadOnly)
+                if ((fInfoOld.Attributes & FileAttributes.ReadOnly) == FileAttributes.ReadOnly)
                 {
-                    Monitor.Exit(this.objLock);
                     if (this.UpdateEvent != null)
                     {
                         string msg = string.Format("目标文件 {0} 不可写入", strDst);
@@ -566,23 +577,36 @@ namespace AutoUpdater2
                     return false;
                 }
             }
-            this.unzip(strSrc, strDst);
+            if (!this.unzip(strSrc, strDst))
+            {
+                if (this.UpdateEvent != null)
+                {
+                    this.UpdateEvent.Invoke(this, new UpdateEventArgs(EVENT_TYPE.ERROR, string.Format("目标文件 {0} 写入失败", strDst)));
+                }
+                return false;
+            }
             try
             {
                 File.Delete(strSrc);
             }
             catch (Exception)
             {
+                if (this.UpdateEvent != null)
+                {
+                    this.UpdateEvent.Invoke(this, new UpdateEventArgs(EVENT_TYPE.ERROR, string.Format("删除更新文件 {0} 失败", strSrc)));
+                }
                 return false;
             }
             return true;
         }
 
-        private void unzip(string zipfile, string unzipTo)
+        private bool unzip(string zipfile, string unzipTo)
         {
+            ZipInputStream inputStream = null;
+            FileStream streamWriter = null;
             try
             {
-                ZipInputStream inputStream = new ZipInputStream(File.OpenRead(zipfile));
+                inputStream = new ZipInputStream(File.OpenRead(zipfile));
                 while (true)
                 {
                     ZipEntry ent = inputStream.GetNextEntry();
@@ -605,7 +629,7 @@ namespace AutoUpdater2
                             path = path + ent.Name;
                             path = path.Replace("/", @"\");
                             path = path.Substring(0, path.LastIndexOf(@"\") + 1);
-                            string target = path + ent.Name;
+                            string target = path + fileName;
                             if (!IsInsideFolder(baseFolder, path) || !IsInsideFolder(baseFolder, target))
                             {
                                 continue;
@@ -617,7 +641,7 @@ namespace AutoUpdater2
                             // Under Mono the running AutoUpgrade.exe is mapped from its file: a new file takes its
                             // place, so that the old one is not rewritten under it.
                             File.Delete(target);
-                            FileStream streamWriter = File.Create(target);
+                            streamWriter = File.Create(target);
                             int size = 0x800;
                             byte[] data = new byte[0x7ff];
                             while (true)
@@ -633,6 +657,7 @@ namespace AutoUpdater2
                         }
                         catch (Exception)
                         {
+                            return false;
                         }
                     }
                 }
@@ -640,7 +665,20 @@ namespace AutoUpdater2
             }
             catch (Exception)
             {
+                return false;
             }
+            finally
+            {
+                if (streamWriter != null)
+                {
+                    streamWriter.Close();
+                }
+                if (inputStream != null)
+                {
+                    inputStream.Close();
+                }
+            }
+            return true;
         }
 
         private static bool IsInsideFolder(string folder, string target)
