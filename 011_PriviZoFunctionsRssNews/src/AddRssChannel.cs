@@ -181,7 +181,7 @@ namespace PriviZo.Functions.RssNews
                     MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
                 return;
             }
-            Regex http = new Regex(@"^[a-zA-z]+://.*$", RegexOptions.IgnoreCase);
+            Regex http = new Regex(@"^[a-zA-Z]+://.*$", RegexOptions.IgnoreCase);
             if (!http.IsMatch(uri))
             {
                 MessageBox.Show(ndResource.Language.GetString("RssNews.Message.NotRssAddress"), ndResource.Language.GetString("Common.Message.Info"),

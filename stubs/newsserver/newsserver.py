@@ -10,7 +10,8 @@ DATA_FOLDER/news/<id>/          one channel's news: HTML files (and NdImages/) w
                                 than the last update the client sends (else an empty body), whose last
                                 field is the URL of a zip of that folder built on request
                                 (/rss/package/<id>.zip)
-anything else                   served as a plain file of DATA_FOLDER (e.g. a user channel's feed)
+anything else                   served as a plain file of DATA_FOLDER (e.g. a user channel's feed; a .gb
+                                file is a feed sent as charset gb2312)
 """
 import base64, io, os, sys, time, zipfile
 from email.utils import formatdate
@@ -77,7 +78,7 @@ class Handler(BaseHTTPRequestHandler):
         full = os.path.normpath(os.path.join(DATA, path.lstrip('/')))
         if not full.startswith(DATA + os.sep):
             return self.send_error(404)
-        types = {'.xml': 'text/xml; charset=utf-8', '.jpg': 'image/jpeg', '.png': 'image/png'}
+        types = {'.xml': 'text/xml; charset=utf-8', '.gb': 'text/xml; charset=gb2312', '.jpg': 'image/jpeg', '.png': 'image/png'}
         return self.send_file(full, types.get(os.path.splitext(full)[1].lower(), 'text/html; charset=utf-8'))
 
     def send_file(self, full, ctype):

@@ -87,7 +87,7 @@ public class RssTests : IDisposable
     public void LoadSiteReadsServerAndPhoneChannelsAndSaveSiteWritesCheckedStates()
     {
         DateTime recent = DateTime.Now.AddDays(-1);
-        File.WriteAllText(data + "/channels.ini", "[Suite]\r\n3=`Tech`x`http://news.example/3\r\n4=`Sport`x`http://news.example/4\r\n");
+        File.WriteAllText(data + "/channels.ini", "[Suite] \r\n3=`Tech`x`http://news.example/3\r\n4=`Sport`x`http://news.example/4\r\n \r\n");
         PhoneFile(StaticCheckClass.iPhoneIniPath + "UserDefineChannel.plist", "[Mine]\r\nBlog=http://feeds.example/blog.xml\r\n");
         PhoneFile(StaticCheckClass.iPhoneIniPath + "RssSource.plist", "[Suite]\r\nTech=True`" + recent + "\r\n");
         var manage = new BookedChannelManage();
@@ -115,13 +115,16 @@ public class RssTests : IDisposable
         Sites sites = new Sites();
         ChannelCollection mine = sites[manage.AddSite(ref sites, "Mine")];
         manage.AddChannel(ref mine, "Blog", "http://feeds.example/blog.xml");
+        manage.saveSite(sites);
         Channel blog = mine[0];
         manage.EditChannel(ref mine, ref blog, "Blog2", "http://feeds.example/blog2.xml");
+        manage.EditChannel(ref mine, ref blog, "Blog2", "http://feeds.example/blog3.xml");
         manage.EditSite(ref mine, "Ours");
         Sites loaded = manage.loadSite();
         Assert.Equal("Ours", loaded[0].Site);
         Assert.Equal("Blog2", loaded[0][0].Title);
-        Assert.Equal("http://feeds.example/blog2.xml", loaded[0][0].Link);
+        Assert.Equal("http://feeds.example/blog3.xml", loaded[0][0].Link);
+        Assert.True(loaded[0][0].IsChecked);
 
         manage.RemoveChannel(ref mine, blog);
         Assert.Equal(0, mine.Count);
@@ -151,14 +154,14 @@ public class RssTests : IDisposable
             Control ok = dialog.Controls.Find("btn_ok", false)[0];
             Assert.Equal("添加栏目", dialog.Text);
             MethodInfo click = typeof(Control).GetMethod("OnClick", BindingFlags.NonPublic | BindingFlags.Instance);
-            foreach (string[] bad in new[] { new[] { " ", "http://a/b.xml" }, new[] { "News", "not an address" }, new[] { "Blog", "http://a/b.xml" } })
+            foreach (string[] bad in new[] { new[] { " ", "http://a/b.xml" }, new[] { "News", "not an address" }, new[] { "News", "h_p://a/b.xml" }, new[] { "Blog", "http://a/b.xml" } })
             {
                 name[0].Text = bad[0];
                 link[0].Text = bad[1];
                 click.Invoke(ok, new object[] { EventArgs.Empty });
                 Assert.True(dialog.Visible);
             }
-            Assert.Equal(3, messages);
+            Assert.Equal(4, messages);
             Assert.Equal(1, channels.Count);
 
             name[0].Text = "News";
@@ -181,8 +184,9 @@ public class RssTests : IDisposable
     {
         string fresh = DateTime.UtcNow.AddHours(-1).ToString("r"), had = DateTime.UtcNow.AddHours(-2).ToString("r");
         using (var pic = new Bitmap(560, 100)) pic.Save(data + "/pic.png", System.Drawing.Imaging.ImageFormat.Png);
-        File.WriteAllText(data + "/feed.xml", "<?xml version=\"1.0\"?><rss><channel><title>Blog</title>"
-            + "<item><title>Fresh</title><link>http://feeds.example/1</link><description>&lt;p&gt;Hello&lt;img src=\"http://feeds.example/pic.png\" /&gt;&lt;/p&gt;</description><pubDate>" + fresh + "</pubDate></item>"
+        File.WriteAllText(data + "/feed.xml", "<?xml version=\"1.0\"?><rss><channel><title>Blog</title><pubDate>" + DateTime.UtcNow.AddDays(-3).ToString("r") + "</pubDate>"
+            + "<item><title>Fresh</title><link>http://feeds.example/1</link><description>&lt;p&gt;Hello&lt;img src=\"http://feeds.example/pic.png\" /&gt;&lt;img src=pic.png&gt;&lt;/p&gt;"
+            + "&lt;style&gt;p{}&lt;/style&gt;Kept&lt;script&gt;a()&lt;/script&gt;Too&lt;style&gt;q{}&lt;/style&gt;&lt;script&gt;b()&lt;/script&gt;</description><pubDate>" + fresh + "</pubDate></item>"
             + "<item><title>Had</title><link>http://feeds.example/2</link><description>Old one</description><pubDate>" + had + "</pubDate></item></channel></rss>");
         File.WriteAllText(data + "/channels.ini", "[Suite]\r\n7=`Headlines`x`y\r\n");
         string story = "Story(" + Stamp(DateTime.Now) + ").html";
@@ -191,8 +195,9 @@ public class RssTests : IDisposable
         var infos = new NewsInfoCollection();
         infos.Add(new NewsInfo { Title = "Story", Summary = "s", FileFullPath = story, UpdateDate = DateTime.Now, NewsType = "Headlines", Source = "Suite", FileSize = 18, Keyword = "" });
         ObjectSerializable.SerialNewsInfo(infos, data + "/news/7/NewsInfo.xml");
-        PhoneFile(StaticCheckClass.iPhoneIniPath + "UserDefineChannel.plist", "[Mine]\r\nBlog=http://feeds.example/feed.xml\r\n");
-        PhoneFile(StaticCheckClass.iPhoneIniPath + "RssSource.plist", "[Mine]\r\nBlog=True\r\n[Suite]\r\nHeadlines=True\r\n");
+        File.WriteAllBytes(data + "/feed.gb", System.Text.Encoding.GetEncoding("GB2312").GetBytes("<rss><channel><item><title>新闻</title><link>http://feeds.example/3</link><description>中文</description><pubDate>" + fresh + "</pubDate></item></channel></rss>"));
+        PhoneFile(StaticCheckClass.iPhoneIniPath + "UserDefineChannel.plist", "[Mine]\r\nBlog=http://feeds.example/feed.xml\r\nGb=http://feeds.example/feed.gb\r\n");
+        PhoneFile(StaticCheckClass.iPhoneIniPath + "RssSource.plist", "[Mine]\r\nBlog=True\r\nGb=True\r\n[Suite]\r\nHeadlines=True\r\n");
         PhoneFile(StaticCheckClass.iPhoneNewsPath + "Mine/Blog/Had(" + had.Replace(':', '_') + ").html", "had");
         StaticCheckClass.rssDb.Reload();
 
@@ -203,24 +208,26 @@ public class RssTests : IDisposable
         feed.ReadFinish += (s, updated, timedOut, unchanged) => { counts = new[] { updated, timedOut, unchanged }; done.Set(); };
         feed.Download();
         Assert.True(done.WaitOne(60000));
-        Assert.Equal(new[] { 2, 0, 0 }, counts);
+        Assert.Equal(new[] { 3, 0, 0 }, counts);
+        Assert.True(feed.FullSite[1][0].LastModified < DateTime.Now.AddDays(-2));
 
         string blog = StaticCheckClass.LocalNewsDic + "Mine\\Blog\\";
-        Assert.Contains("Hello", File.ReadAllText(blog + "Fresh(" + fresh.Replace(':', '_') + ").html"));
+        Assert.Contains("KeptToo", File.ReadAllText(blog + "Fresh(" + fresh.Replace(':', '_') + ").html"));
         Assert.False(File.Exists(blog + "Had(" + had.Replace(':', '_') + ").html"));
         using (Image image = Image.FromStream(File.OpenRead(Directory.GetFiles(blog + "NdImages")[0])))
             Assert.Equal(new Size(280, 50), image.Size);
         Assert.True(File.Exists(StaticCheckClass.LocalNewsDic + "Suite\\Headlines\\" + story));
+        Assert.DoesNotContain(Directory.GetFiles(Folder.TempFolder, "*.tmp"), f => File.ReadAllText(f).StartsWith("<?xml"));
         // Had is on the phone without rss.db there: it enters the database as old news.
-        Assert.Equal("Fresh;Had;Story;", Names(Rows(Folder.TempFolder + "rss.db")));
+        Assert.Equal("Fresh;Had;Story;新闻;", Names(Rows(Folder.TempFolder + "rss.db")));
 
-        // Right after, no suite news is newer than the channel's last update (Blog's are not on the phone yet: it sits out).
-        feed.FullSite[1][0].IsChecked = false;
+        // Right after, no suite news is newer than the channel's last update (Blog's and Gb's are not on the phone yet: they sit out).
+        feed.FullSite[1][0].IsChecked = feed.FullSite[1][1].IsChecked = false;
         done.Reset();
         feed.Download();
         Assert.True(done.WaitOne(60000));
         Assert.Equal(new[] { 0, 0, 1 }, counts);
-        Assert.Equal("Fresh;Had;Story;", Names(Rows(Folder.TempFolder + "rss.db")));
+        Assert.Equal("Fresh;Had;Story;新闻;", Names(Rows(Folder.TempFolder + "rss.db")));
     }
 
     [Fact]
@@ -283,6 +290,7 @@ public class RssTests : IDisposable
         Assert.True(db.DeleteEmptyLink());
         Assert.Equal("A;", Names(Rows(Folder.TempFolder + "rss.db")));
 
+        PhoneFile(StaticCheckClass.iPhoneNewsPath + "Mine/Blog/NoDate.html", "n");
         Assert.True(db.Reload(true));
         Assert.True(new OldNewsManage().InsertOldNews());
         Assert.Equal("A;", Names(Rows(Folder.TempFolder + "rss.db")));

@@ -63,7 +63,7 @@ namespace PriviZo.Functions.RssNews.RssUtility
                 bool first = true;
                 for (int i = 0; i < rows.Length; i++)
                 {
-                    if (rows[i].Trim() == String.Empty)
+                    if (rows[i].Trim() == String.Empty && i + 1 < rows.Length)
                     {
                         continue;
                     }
@@ -75,7 +75,7 @@ namespace PriviZo.Functions.RssNews.RssUtility
                             sites.Add(channels);
                         }
                         channels = new ChannelCollection();
-                        channels.Site = rows[i].TrimStart(new char[] { '[' }).TrimEnd(new char[] { ']' });
+                        channels.Site = rows[i].Trim().TrimStart(new char[] { '[' }).TrimEnd(new char[] { ']' });
                         first = false;
                     }
                     else if (rows[i].Trim() != String.Empty)
@@ -250,7 +250,7 @@ namespace PriviZo.Functions.RssNews.RssUtility
 
             rssFile.DownloadIni();
             IniClass.SetIniSectionKey(channels.Site, channelName, IniClass.GetIniSectionKey(channels.Site, channel.Title, StaticCheckClass.LocalIniPath), StaticCheckClass.LocalIniPath);
-            IniClass.DeleteSectionKey(channels.Site, channel.Title, StaticCheckClass.LocalIniPath);
+            if (channelName != channel.Title) IniClass.DeleteSectionKey(channels.Site, channel.Title, StaticCheckClass.LocalIniPath);
             rssFile.UploadIni();
 
             channel.Title = channelName;

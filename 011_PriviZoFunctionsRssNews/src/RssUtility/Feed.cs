@@ -192,7 +192,8 @@ namespace PriviZo.Functions.RssNews.RssUtility
 
                 using (Stream stream = (Stream)response.GetResponseStream())
                 {
-                    if (Get_CH(response.Headers["Content-Type"].ToString()) == "GBK")
+                    string charset = Get_CH(response.ContentType ?? string.Empty).ToUpper();
+                    if (charset == "GBK" || charset == "GB2312")
                     {
                         StreamReader streamReader = new StreamReader(stream, Encoding.GetEncoding("GB2312"));
                         doc.Load(streamReader);
@@ -222,7 +223,7 @@ namespace PriviZo.Functions.RssNews.RssUtility
                             lastModified = Convert.ToDateTime(strDace);
                         }
                         //判断如果响应的修改时间高于当前日期则返回当前日期
-                        if (DateTime.Now > responseModified)
+                        else if (DateTime.Now > responseModified)
                         {
                             lastModified = responseModified;
                         }
@@ -311,7 +312,7 @@ namespace PriviZo.Functions.RssNews.RssUtility
 
                             //把item加到channel
                             channel.Items.Add(item);
-                            saveFile(item.PubDate, item.Link, channel, item.Title, cntString, siteName, channel.Title, isSystemDefine);
+                            if (!saveFile(item.PubDate, item.Link, channel, item.Title, cntString, siteName, channel.Title, isSystemDefine)) continue;
                             isUpdate = true;
                             //每下载1条新闻通知界面刷新进度
                             if (readProgress != null)
@@ -510,11 +511,11 @@ namespace PriviZo.Functions.RssNews.RssUtility
         private string handleHtml(string strPage)
         {
 
-            Regex re = new Regex(@"<script[\s\S]+</script *>",
+            Regex re = new Regex(@"<script[\s\S]+?</script *>",
                 RegexOptions.IgnoreCase | RegexOptions.Multiline);
             strPage = re.Replace(strPage, "");
 
-            re = new Regex(@"<style[\s\S]+</style *>",
+            re = new Regex(@"<style[\s\S]+?</style *>",
                 RegexOptions.IgnoreCase | RegexOptions.Multiline);
             strPage = re.Replace(strPage, "");
 
@@ -581,9 +582,12 @@ namespace PriviZo.Functions.RssNews.RssUtility
         {
             if (string.IsNullOrEmpty(channel.Link)) return string.Empty;
             string bashPath = channel.Link.Substring(0, channel.Link.LastIndexOf('/'));
-            string subString = relativePath.Substring(relativePath.ToLower().IndexOf("src="));
+            int srcIndex = relativePath.ToLower().IndexOf("src=");
+            if (srcIndex < 0) return string.Empty;
+            string subString = relativePath.Substring(srcIndex);
             int firstIndex = subString.IndexOf('"');
             int nextIndex = subString.LastIndexOf('"');
+            if (nextIndex <= firstIndex) return string.Empty;
             int length = nextIndex - firstIndex - 1;
             subString = subString.Substring(firstIndex + 1, length);
 
@@ -619,7 +623,7 @@ namespace PriviZo.Functions.RssNews.RssUtility
                         {
                             di.Create();
                         }
-                        string fileName = imgPath.Substring(imgPath.LastIndexOf('/') + 1);
+                        string fileName = PriviZo.SDK.Utility.Common.GetLegalWinName(imgPath.Substring(imgPath.LastIndexOf('/') + 1));
                         if (fileName.Length > 100)
                         {
                             fileName = fileName.Substring(fileName.Length - 20);
@@ -666,6 +670,7 @@ namespace PriviZo.Functions.RssNews.RssUtility
         private string Get_CH(string s)
         {
             int tempch = s.IndexOf("charset=") + 8;
+            if (tempch < 8) return string.Empty;
             return s.Substring(tempch, s.Length - tempch);
         }
 

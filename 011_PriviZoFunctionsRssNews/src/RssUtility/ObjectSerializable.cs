@@ -18,13 +18,19 @@ namespace PriviZo.Functions.RssNews.RssUtility
                 try
                 {
                     XmlSerializer xs = new XmlSerializer(typeof(NewsInfoCollection));
-                    Stream stream = new FileStream(tempFile, FileMode.Open, FileAccess.Read);
-                    NewsInfoCollection newsInfos = (NewsInfoCollection)xs.Deserialize(stream);
-                    return newsInfos;
+                    using (Stream stream = new FileStream(tempFile, FileMode.Open, FileAccess.Read))
+                    {
+                        NewsInfoCollection newsInfos = (NewsInfoCollection)xs.Deserialize(stream);
+                        return newsInfos;
+                    }
                 }
                 catch
                 {
                     return null;
+                }
+                finally
+                {
+                    File.Delete(tempFile);
                 }
             }
             return null;
@@ -73,11 +79,16 @@ namespace PriviZo.Functions.RssNews.RssUtility
                         {
                             if (f.EndsWith(".html"))
                             {
-                                var t = f.Substring(0, f.LastIndexOf('('));
-                                var dt = DateTime.Parse(f.Substring(f.LastIndexOf('(') + 1, f.LastIndexOf(')') - f.LastIndexOf('(') - 1).Replace('_', ':'));
-                                long size = StaticCheckClass.ndMobile.FileSize(StaticCheckClass.iPhoneNewsPath + siteDir + "/"
-                                    + chanelDir + "/" + f);
-                                StaticCheckClass.rssDb.InsertRss(t,"", siteDir + "/" + chanelDir + "/" + f, dt, chanelDir, siteDir, (int)size, string.Empty);
+                                // A name without a readable "(date)" is skipped.
+                                try
+                                {
+                                    var t = f.Substring(0, f.LastIndexOf('('));
+                                    var dt = DateTime.Parse(f.Substring(f.LastIndexOf('(') + 1, f.LastIndexOf(')') - f.LastIndexOf('(') - 1).Replace('_', ':'));
+                                    long size = StaticCheckClass.ndMobile.FileSize(StaticCheckClass.iPhoneNewsPath + siteDir + "/"
+                                        + chanelDir + "/" + f);
+                                    StaticCheckClass.rssDb.InsertRss(t,"", siteDir + "/" + chanelDir + "/" + f, dt, chanelDir, siteDir, (int)size, string.Empty);
+                                }
+                                catch { }
                             }
                         }
                     }

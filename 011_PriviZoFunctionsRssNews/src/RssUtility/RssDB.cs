@@ -104,10 +104,7 @@ namespace PriviZo.Functions.RssNews.RssUtility
                     // copying.
                     if (!isCreateDB && iphone.Exists(rssDBOnPhone))
                     {
-                        if (!iphone.DownFromPhone(rssDBOnPhone, mstrRssTempDB))
-                        {
-                            result = false;
-                        }
+                        result = iphone.DownFromPhone(rssDBOnPhone, mstrRssTempDB);
                     }
                     else
                     {
@@ -122,7 +119,6 @@ namespace PriviZo.Functions.RssNews.RssUtility
                     }
                     string sqlCon = "Data Source=" + mstrRssTempDB + ";Version=3";
                     rssConn = PriviZo.SDK.Utility.SQLiteClass.GetSQLiteConnection(sqlCon);
-                    result = true;
                 }
             }
             catch
@@ -393,11 +389,12 @@ namespace PriviZo.Functions.RssNews.RssUtility
                         {
                             cmdsql = "delete from [rssinfo] where Id={0}";
                             cmdsql = String.Format(cmdsql, dr[0].ToString());
-                            // The same error variable is reused for every row's delete.
+                            // The same error variable is reused for every row's delete, so a failed
+                            // delete stays in it for the result.
                             SQLiteClass.ExecuteNoneQuery(cmdsql, this.rssConn, null, null, ref error);
                         }
                     }
-                    result = true;
+                    result = string.IsNullOrEmpty(error);
                 }
             }
             catch
@@ -440,6 +437,10 @@ namespace PriviZo.Functions.RssNews.RssUtility
             catch
             {
                 result = false;
+            }
+            finally
+            {
+                CloseConnect();
             }
             //返回结果
             return result;
