@@ -1,4 +1,4 @@
-/* Stand-in for the few CoreFoundation functions that 009_PriviZoMobileiPhone's CFConverter declares and
+/* Stand-in for the few CoreFoundation functions that PriviZoMobileiPhone's CFConverter declares and
  * calls: CFData and CFString objects (no reference counting, never freed). A CFString keeps its text in
  * UTF-8; lengths and ranges count UTF-16 units, as CoreFoundation's do. Encodings: UTF-8 and UTF-16LE. */
 #include <iconv.h>

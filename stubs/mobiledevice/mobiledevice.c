@@ -1,5 +1,5 @@
 /* Stand-in for Apple's MobileDevice library (iTunesMobileDevice.dll) and a phone, for the functions that
- * 009_PriviZoMobileiPhone's iPhone declares and calls. Not Apple's code: a plain replacement that serves a
+ * PriviZoMobileiPhone's iPhone declares and calls. Not Apple's code: a plain replacement that serves a
  * folder of this machine as the phone.
  * - The folder named by the environment variable PHONE_ROOT (read when iPhone subscribes) is the phone's
  *   file system root; while it does not exist no device is reported. A watcher thread reports the folder

@@ -1,5 +1,5 @@
 /* Stand-in for p2pdll.dll, the vendor's native P2P download library, which cannot be had. It holds
- * only the functions that 010_P2PDownload calls. There is no P2P network here: NdP2PInit claims
+ * only the functions that P2PDownload calls. There is no P2P network here: NdP2PInit claims
  * the client port (it listens there, serving no peers), NdP2PDown fetches the URL from its own
  * server with libcurl (a file:// URL copies the file) and returns the E_DOWN_RESULT codes, and a
  * finished file stays in the seeding list until NdP2PStopSeedPath or NdP2PEnd. No progress

@@ -1,5 +1,5 @@
 #!/usr/bin/env python3
-"""Stand-in for the vendor's update server (001_AutoUpdater2): publishes a folder of new program
+"""Stand-in for the vendor's update server (AutoUpgrade): publishes a folder of new program
 files as an update site in the layout the updater reads, to be served by python3's http.server.
 
     publish.py SRC SITE URL [--opt OPTSRC] [--version V] [--history TEXT]

@@ -15,7 +15,7 @@ using Xunit;
 
 namespace CSharpTests {
     /// <summary>
-    /// The updater's jobs (001_AutoUpdater2) through Updater as MainForm drives it, against a site
+    /// The updater's jobs (AutoUpgrade) through Updater as MainForm drives it, against a site
     /// that the stand-in publisher (stubs/updateserver) builds and python3's http.server serves on
     /// 127.0.0.1. The program folder is a temp folder: Mono takes Application.ExecutablePath, and
     /// so FolderUtility.AppFolder, from the first command-line argument, which the test points at

@@ -9,7 +9,7 @@ Imports PkgInstaller
 Imports Xunit
 
 ''' <summary>
-''' 007_PkgInstaller: each branch of Main through the program's own forms and methods.
+''' PkgInstaller: each branch of Main through the program's own forms and methods.
 ''' </summary>
 Public Class PkgInstallerTests
     Implements IDisposable
