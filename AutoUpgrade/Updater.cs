@@ -185,8 +185,8 @@ namespace AutoUpdater2
             }
             // 下载升级配置文件
             HttpClass http = new HttpClass();
-            upgradeUrl = http.DownLoadFile(upgradeUrl);
-            if (!File.Exists(upgradeUrl))
+            string upgradeConfigFile = http.DownLoadFile(upgradeUrl);
+            if (!File.Exists(upgradeConfigFile))
             {
                 // 下载升级配置文件失败
                 if (this.UpdateEvent != null)
@@ -196,13 +196,13 @@ namespace AutoUpdater2
                 return;
             }
             // 读取Update段，Version键key值
-            this.m_strNewVer = IniClass.GetIniSectionKey("Update", "Version", upgradeUrl);
-            this.m_strNewOptVer = IniClass.GetIniSectionKey("OptUpdate", "Version", upgradeUrl);
+            this.m_strNewVer = IniClass.GetIniSectionKey("Update", "Version", upgradeConfigFile);
+            this.m_strNewOptVer = IniClass.GetIniSectionKey("OptUpdate", "Version", upgradeConfigFile);
             // 读取Update段，LastDate键key值
-            this.m_strLastDate = IniClass.GetIniSectionKey("Update", "LastDate", upgradeUrl);
-            this.m_strOptLastDate = IniClass.GetIniSectionKey("OptUpdate", "LastDate", upgradeUrl);
-            string updateHistoryUrl = IniClass.GetIniSectionKey("Update", "HisUrl", upgradeUrl);
-            string optUpdateHistoryUrl = IniClass.GetIniSectionKey("OptUpdate", "HisUrl", upgradeUrl);
+            this.m_strLastDate = IniClass.GetIniSectionKey("Update", "LastDate", upgradeConfigFile);
+            this.m_strOptLastDate = IniClass.GetIniSectionKey("OptUpdate", "LastDate", upgradeConfigFile);
+            string updateHistoryUrl = IniClass.GetIniSectionKey("Update", "HisUrl", upgradeConfigFile);
+            string optUpdateHistoryUrl = IniClass.GetIniSectionKey("OptUpdate", "HisUrl", upgradeConfigFile);
             string strLast = IniClass.GetIniSectionKey("Upgrade", "LastUpgrade", FolderUtility.ConfigInifile);
             bool bNeedMustUpdate = false;
             bool bNeedOptUpdate = false;
@@ -245,7 +245,7 @@ namespace AutoUpdater2
             {
                 string url = "";
                 // 得到更新包访问的URL
-                url = IniClass.GetIniSectionKey("Update", "PkgUrl", upgradeUrl);
+                url = IniClass.GetIniSectionKey("Update", "PkgUrl", upgradeConfigFile);
                 // 下载更新文件列表，并parse、赋值m_lstMustInfo对象
                 this.m_lstMustInfo = this.DownloadUpdateFileList(url);
                 this.m_lstMustInfo = this.GetActureNeedToUpdate(this.m_lstMustInfo);
@@ -272,7 +272,7 @@ namespace AutoUpdater2
             if (!bNeedOptUpdate)
             {
                 string url = "";
-                url = IniClass.GetIniSectionKey("OptUpdate", "PkgUrl", upgradeUrl);
+                url = IniClass.GetIniSectionKey("OptUpdate", "PkgUrl", upgradeConfigFile);
                 this.m_lstOptInfo = this.DownloadUpdateFileList(url);
                 this.m_lstOptInfo = this.GetActureNeedToUpdate(this.m_lstOptInfo);
                 if (this.m_lstOptInfo.Count == 1 && this.m_lstOptInfo[0].strFileName.ToLower().EndsWith("settings.ini"))
