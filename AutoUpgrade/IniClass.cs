@@ -24,7 +24,6 @@ namespace AutoUpdater2
             // The buffer size passed to the API must match this allocation, or the call could
             // write past it.
             IntPtr ptr = Marshal.AllocHGlobal(255);
-            ptr.ToString();
             i = GetPrivateProfileStringA(sSection, sKey, "", ptr, 255, sIniFileName);
             // The API returns the number of characters copied without the terminator, so reading
             // exactly i characters drops the trailing null; values longer than 254 characters come

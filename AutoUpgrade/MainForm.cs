@@ -268,7 +268,6 @@ namespace AutoUpdater2
         {
             m_eOperation = OPERATION.UPDATENOW;
             btnNow.Enabled = false;
-            btnNow.Enabled = false;
             // Locking the panel stops the optional-file checkbox from changing while the download
             // runs.
             panel1.Enabled = false;

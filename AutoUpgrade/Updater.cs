@@ -35,9 +35,7 @@ namespace AutoUpdater2
 
         public void CheckUpdate()
         {
-            bool b = false;
-            b = this._IsLocalUpdateAvailable();
-            if (b)
+            if (this._IsLocalUpdateAvailable())
             {
                 if (this.UpdateEvent != null)
                 {
@@ -161,8 +159,7 @@ namespace AutoUpdater2
             {
                 return lstInfo;
             }
-            lstInfo = this.ParseFileList(strFile);
-            return lstInfo;
+            return this.ParseFileList(strFile);
         }
 
         private void _CheckNetUpdate() // 检查网络升级
