@@ -57,7 +57,7 @@ Public Module IniClass
     End Sub
 
     Public Function GetIniAllSection(ByVal sIniFileName As String) As String()
-        Return GetProfileString(Nothing, Nothing, 32768, sIniFileName).Split(New Char() {ChrW(0)}, StringSplitOptions.RemoveEmptyEntries)
+        Return GetProfileString(Nothing, Nothing, 32768, sIniFileName).Split(New Char() {ControlChars.NullChar}, StringSplitOptions.RemoveEmptyEntries)
     End Function
 
     ''' <summary>
