@@ -40,17 +40,17 @@ namespace P2PDownload {
         /// <summary>
         /// 最大做种心跳次数。做种超过一定时间会自动释放。
         /// </summary>
-        private static int MaxSeek = 600;
+        private static int MaxSeedTicks = 600;
 
         /// <summary>
         /// 做种心跳包时间，单位：毫秒
         /// </summary>
-        private const int SeekInterval = 5000;
+        private const int SeedInterval = 5000;
 
         /// <summary>
         /// 做种列表
         /// </summary>
-        private Dictionary<P2pTaskInfo, int> _p2pSeek;
+        private Dictionary<P2pTaskInfo, int> _p2pSeeds;
 
         private Dictionary<int, P2pTaskInfo> _p2pList;
 
@@ -67,11 +67,11 @@ namespace P2PDownload {
             this._handleMsg = IntPtr.Zero;
 
             this._timer = new System.Windows.Forms.Timer();
-            this._timer.Interval = SeekInterval;
+            this._timer.Interval = SeedInterval;
             this._timer.Tick += new EventHandler(_timer_Tick);
             this._timer.Enabled = false;
 
-            this._p2pSeek = new Dictionary<P2pTaskInfo, int>();
+            this._p2pSeeds = new Dictionary<P2pTaskInfo, int>();
             this._p2pList = new Dictionary<int, P2pTaskInfo>();
 
             this._seedPath = Path.Combine(Application.StartupPath, "P2PSeed");
@@ -89,7 +89,7 @@ namespace P2PDownload {
         /// <param name="sender"></param>
         /// <param name="e"></param>
         private void _timer_Tick(object sender, EventArgs e) {
-            if (this._p2pSeek == null || this._p2pSeek.Count == 0) {
+            if (this._p2pSeeds == null || this._p2pSeeds.Count == 0) {
                 this._timer.Stop();
             }
             else {
@@ -97,22 +97,22 @@ namespace P2PDownload {
                 // it is being enumerated.
                 List<P2pTaskInfo> removeList = new List<P2pTaskInfo>();
                 List<P2pTaskInfo> itemChangeList = new List<P2pTaskInfo>();
-                foreach (KeyValuePair<P2pTaskInfo, int> item in this._p2pSeek) {
-                    if (item.Value + 1 >= MaxSeek) {
+                foreach (KeyValuePair<P2pTaskInfo, int> item in this._p2pSeeds) {
+                    if (item.Value + 1 >= MaxSeedTicks) {
                         removeList.Add(item.Key);
                     }
                     else itemChangeList.Add(item.Key);
                 }
                 foreach (P2pTaskInfo item in itemChangeList) {
-                    this._p2pSeek[item] = this._p2pSeek[item] + 1;
+                    this._p2pSeeds[item] = this._p2pSeeds[item] + 1;
                 }
                 if (removeList.Count > 0) {
                     foreach (P2pTaskInfo item in removeList) {
                         this.StopSeed(item);
-                        this._p2pSeek.Remove(item);
+                        this._p2pSeeds.Remove(item);
                     }
                 }
-                if (this._p2pSeek.Count == 0) this._timer.Stop();
+                if (this._p2pSeeds.Count == 0) this._timer.Stop();
             }
         }
 
@@ -213,9 +213,9 @@ namespace P2PDownload {
             Stopwatch watch = new Stopwatch();
             watch.Start();
             bool ret = false;
-            // Converts seconds to 5-second ticks. Example: seedTimes 300 gives MaxSeek 60. Because
-            // MaxSeek is static, this affects every instance.
-            if (seedTimes > 0) MaxSeek = seedTimes / 5;
+            // Converts seconds to 5-second ticks. Example: seedTimes 300 gives MaxSeedTicks 60.
+            // Because MaxSeedTicks is static, this affects every instance.
+            if (seedTimes > 0) MaxSeedTicks = seedTimes / 5;
             try {
                 // The message window's handle is passed to the native download as hwnd, and
                 // progress arrives through its handler. The window must exist before any download
@@ -531,8 +531,8 @@ namespace P2PDownload {
                     info.DoDownloadProgress(e);
                 }
 
-                if (!this._p2pSeek.ContainsKey(info)) {
-                    this._p2pSeek.Add(info, 0);
+                if (!this._p2pSeeds.ContainsKey(info)) {
+                    this._p2pSeeds.Add(info, 0);
                     if (!this._timer.Enabled) this._timer.Start();
                 }
                 this.DoAssignP2pList();

@@ -253,12 +253,12 @@ namespace CSharpTests {
         }
 
         [Fact]
-        public void TheSeedingTimerReleasesASeedAfterMaxSeekTicks() {
+        public void TheSeedingTimerReleasesASeedAfterMaxSeedTicks() {
             var p2p = Start(5); // five seconds of seeding: one tick of the seeding timer
             P2pTaskInfo info = Task("seed", null);
             p2p.DownFile(info, false);
             var seeds = (Dictionary<P2pTaskInfo, int>)typeof(global::P2PDownload.P2PDownload)
-                .GetField("_p2pSeek", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(p2p);
+                .GetField("_p2pSeeds", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(p2p);
             Assert.True(seeds.ContainsKey(info));
             Assert.True(Pump(() => seeds.Count == 0, 12000));
         }
