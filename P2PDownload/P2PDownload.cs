@@ -143,7 +143,7 @@ namespace P2PDownload {
         public int DownFile(P2pTaskInfo info) {
             // The id is assigned here and passed to the native download, so it must be unique
             // among listed tasks.
-            int id = this.GenericId();
+            int id = this.GenerateId();
             info.ID = id;
             info.IsSync = true;
             DoDownload(info);
@@ -157,7 +157,7 @@ namespace P2PDownload {
         /// <param name="isSync">是否采用同步加载方式</param>
         /// <returns>任务ID</returns>
         public int DownFile(P2pTaskInfo info, bool isSync) {
-            int id = this.GenericId();
+            int id = this.GenerateId();
             info.ID = id;
             info.IsSync = isSync;
             DoDownload(info);
@@ -449,7 +449,7 @@ namespace P2PDownload {
         /// 生成任务ID
         /// </summary>
         /// <returns></returns>
-        private int GenericId() {
+        private int GenerateId() {
             // Returns the smallest positive integer not yet used as a key. Example: with keys 1, 2
             // and 4, it returns 3.
             int index = 1;
