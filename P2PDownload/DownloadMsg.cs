@@ -12,7 +12,7 @@ namespace P2PDownload
     /// </summary>
     public class DownloadMsg : Form
     {
-        private DoDownloadHandler f;
+        private DoDownloadHandler _onDownloadHandler;
         private DownloadInfo _downInfo;
         private int _downFlag;
         private System.Windows.Forms.Timer timer;
@@ -24,8 +24,8 @@ namespace P2PDownload
         {
             // Subscribers are only invoked from timer_Tick, with the last received DownloadInfo
             // and flag.
-            add { f += value; }
-            remove { f -= value; }
+            add { _onDownloadHandler += value; }
+            remove { _onDownloadHandler -= value; }
         }
         private string msgFormName = "DownloadMsg";
         private IContainer components = null;
@@ -72,9 +72,9 @@ namespace P2PDownload
             // tick only overwrite _downInfo, so several updates within 10 ms produce one callback
             // with the latest values.
             this.timer.Stop();
-            if (this.f != null)
+            if (this._onDownloadHandler != null)
             {
-                this.f(_downInfo, _downFlag);
+                this._onDownloadHandler(_downInfo, _downFlag);
             }
         }
 
@@ -86,9 +86,9 @@ namespace P2PDownload
         void timer_Elapsed(object sender, ElapsedEventArgs e)
         {
             this.timer.Stop();
-            if (this.f != null)
+            if (this._onDownloadHandler != null)
             {
-                this.f(_downInfo, _downFlag);
+                this._onDownloadHandler(_downInfo, _downFlag);
             }
         }
 
