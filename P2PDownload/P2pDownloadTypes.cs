@@ -196,7 +196,7 @@ namespace P2PDownload
         /// The numeric fields mirror DownloadInfo from nID to llFileSize in the same units:
         /// percent, elapsed hours, minutes and seconds, KB/s, and bytes.
         /// </summary>
-        private int _iD;
+        private int _id;
         private int _per;
         private int _hour;
         private int _min;
@@ -212,8 +212,8 @@ namespace P2PDownload
         /// </summary>
         public int ID
         {
-            get { return _iD; }
-            set { _iD = value; }
+            get { return _id; }
+            set { _id = value; }
         }
 
         /// <summary>
