@@ -99,14 +99,14 @@ namespace P2PDownload
         /// <param name="m"></param>
         protected override void WndProc(ref Message m)
         {
-            // Only message 0x052C with a non-zero WParam and an LParam of 999 is read. WParam is
-            // treated as a pointer to a DownloadInfo and copied out at once. Subscribers are
-            // called later from the timer, not inside WndProc. Every message still reaches
+            // Only WM_DOWNMESSAGE with a non-zero WParam and an LParam of DOWN_FLAG is read.
+            // WParam is treated as a pointer to a DownloadInfo and copied out at once. Subscribers
+            // are called later from the timer, not inside WndProc. Every message still reaches
             // base.WndProc.
-            if (m.Msg == 0x052C)//1324 
+            if (m.Msg == P2PInvoker.WM_DOWNMESSAGE)
             {
                 //当窗口参数和lp参数都不为0，且lp参数等于保留参数的的时候
-                if (m.WParam != IntPtr.Zero && m.LParam.ToInt32() == 999)
+                if (m.WParam != IntPtr.Zero && m.LParam.ToInt32() == P2PInvoker.DOWN_FLAG)
                 {
                     //分析结构体参数
                     _downInfo = ((DownloadInfo)Marshal.PtrToStructure(m.WParam, typeof(DownloadInfo)));
