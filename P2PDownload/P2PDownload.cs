@@ -391,7 +391,7 @@ namespace P2PDownload {
             int ret = P2PInvoker.NdP2PStop(id, stopflag);
             if (ret > 0) {
                 // -199 暂停
-                this.DoDownloadComplete(info, -199);
+                this.DoDownloadComplete(info, (int)E_DOWN_RESULT.e_stop);
             }
             return ret > 0;
         }
@@ -538,7 +538,7 @@ namespace P2PDownload {
                 this.DoAssignP2pList();
             }
             else {
-                if (result == -199) {
+                if (result == (int)E_DOWN_RESULT.e_stop) {
                     if (Logger.IsLog) {
                         string logText =
                             string.Format("暂停任务任务ID:{0},url:{1} \r\n文件保存路径:{2}", info.ID, info.Url, info.SavePath);
@@ -641,21 +641,21 @@ namespace P2PDownload {
             errorMsg = string.Empty;
             bool ret = false;
             switch (e_result) {
-                case 1: errorMsg = "成功"; ret = true; break;
-                case 0: errorMsg = "下载失败"; break;
-                case -200: errorMsg = "无效错误"; break;
-                case -199: errorMsg = "已暂停"; break;
-                case -198: errorMsg = "未初始化"; break;
-                case -197: errorMsg = "id已存在"; break;
-                case -196: errorMsg = "分割块失败"; break;
-                case -192: errorMsg = "连接服务器失败"; break;
-                case -191: errorMsg = "下载地址校验失败"; break;
-                case -190: errorMsg = "校验目录失败"; break;
-                case -187: errorMsg = "创建文件失败"; break;
-                case -182: errorMsg = "磁盘空间不够"; break;
-                case -181: errorMsg = "保存断点失败"; break;
-                case -180: errorMsg = "修改断点失败"; break;
-                case -184: errorMsg = "生成校验失败"; break;
+                case (int)E_DOWN_RESULT.e_success: errorMsg = "成功"; ret = true; break;
+                case (int)E_DOWN_RESULT.e_fail: errorMsg = "下载失败"; break;
+                case (int)E_DOWN_RESULT.e_max: errorMsg = "无效错误"; break;
+                case (int)E_DOWN_RESULT.e_stop: errorMsg = "已暂停"; break;
+                case (int)E_DOWN_RESULT.e_no_init: errorMsg = "未初始化"; break;
+                case (int)E_DOWN_RESULT.e_id_equal: errorMsg = "id已存在"; break;
+                case (int)E_DOWN_RESULT.e_split_block: errorMsg = "分割块失败"; break;
+                case (int)E_DOWN_RESULT.e_url_size: errorMsg = "连接服务器失败"; break;
+                case (int)E_DOWN_RESULT.e_url_fmt: errorMsg = "下载地址校验失败"; break;
+                case (int)E_DOWN_RESULT.e_check_dir: errorMsg = "校验目录失败"; break;
+                case (int)E_DOWN_RESULT.e_file_new_fail: errorMsg = "创建文件失败"; break;
+                case (int)E_DOWN_RESULT.e_space_no_enough: errorMsg = "磁盘空间不够"; break;
+                case (int)E_DOWN_RESULT.e_save_data: errorMsg = "保存断点失败"; break;
+                case (int)E_DOWN_RESULT.e_modifi_data: errorMsg = "修改断点失败"; break;
+                case (int)E_DOWN_RESULT.e_file_chk: errorMsg = "生成校验失败"; break;
                 default: errorMsg = "无效错误"; break;
             }
             return ret;
@@ -674,10 +674,9 @@ namespace P2PDownload {
                 Logger.Instance.Log(logText, true);
             }
 
-            // The arguments are nForce -1 (FORCE_ALL), the message window handle for progress, and
-            // a callback interval of 1000.
-            int e_result = P2PInvoker.NdP2PDown(info.Url, info.SavePath, info.ID, -1, this._handleMsg, IntPtr.Zero, 1000);
-            return e_result;
+            // The arguments are nForce FORCE_ALL, the message window handle for progress, and a
+            // callback interval of 1000.
+            return P2PInvoker.NdP2PDown(info.Url, info.SavePath, info.ID, P2PInvoker.FORCE_ALL, this._handleMsg, IntPtr.Zero, 1000);
         }
     }
 }
