@@ -146,16 +146,14 @@ namespace P2PDownload {
             for (int i = 0; i < tcpCount; i++) {
                 // Adding 4 skips the leading dwNumEntries field to reach row i.
                 IntPtr p = new IntPtr(bufferPtr.ToInt64() + 4 + i * structSize);
-                MIB_TCPROW Row;
-                Row = new MIB_TCPROW();
 
                 //类型转换，序列化
-                Row = (MIB_TCPROW)Marshal.PtrToStructure(p, typeof(MIB_TCPROW));
+                MIB_TCPROW row = (MIB_TCPROW)Marshal.PtrToStructure(p, typeof(MIB_TCPROW));
                 // Ports are stored in network byte order in the low 16 bits. Example: port 8910
                 // (0x22CE) is read raw as 0xCE22.
-                Row.dwLocalPort = ntohs((ushort)Row.dwLocalPort);
-                Row.dwRemotePort = ntohs((ushort)Row.dwRemotePort);
-                tcpTab.TcpTables[i] = Row;
+                row.dwLocalPort = ntohs((ushort)row.dwLocalPort);
+                row.dwRemotePort = ntohs((ushort)row.dwRemotePort);
+                tcpTab.TcpTables[i] = row;
             }
 
             Marshal.FreeHGlobal(bufferPtr);
@@ -175,14 +173,13 @@ namespace P2PDownload {
             try {
                 GetTcpTable(bufferPtr, ref bufferSize, false);
                 if (bufferSize == 0) return false;
-                bufferPtr = Marshal.AllocHGlobal((int)bufferSize);
+                bufferPtr = Marshal.AllocHGlobal(bufferSize);
                 int structSize = Marshal.SizeOf(typeof(MIB_TCPROW));
                 if (GetTcpTable(bufferPtr, ref bufferSize, false) != 0) return false;
                 int tcpCount = Marshal.ReadInt32(bufferPtr);
                 for (int i = 0; i < tcpCount; i++) {
                     IntPtr p = new IntPtr((long)bufferPtr + 4 + i * structSize);
-                    MIB_TCPROW row = new MIB_TCPROW();
-                    row = (MIB_TCPROW)Marshal.PtrToStructure(p, typeof(MIB_TCPROW));
+                    MIB_TCPROW row = (MIB_TCPROW)Marshal.PtrToStructure(p, typeof(MIB_TCPROW));
                     row.dwLocalPort = ntohs((ushort)row.dwLocalPort);
                     row.dwRemotePort = ntohs((ushort)row.dwRemotePort);
                     if (row.dwLocalPort == port && row.dwState == state) {
