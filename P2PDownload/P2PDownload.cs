@@ -592,7 +592,7 @@ namespace P2PDownload {
             // handled in RunWorkerCompleted. Otherwise NdP2PDown blocks the calling thread until
             // it returns.
             if (info.IsSync) {
-                this.SyncDownloadFile(info);
+                this.DownloadFileInBackground(info);
             }
             else {
                 int e_result = 0;
@@ -610,7 +610,7 @@ namespace P2PDownload {
             }
         }
 
-        private void SyncDownloadFile(P2pTaskInfo info) {
+        private void DownloadFileInBackground(P2pTaskInfo info) {
             int e_result = 0;
             info.StartTime = DateTime.Now;
             BackgroundWorker bwMain;
