@@ -118,7 +118,7 @@ namespace P2PDownload {
 
         #region IP2pDownload Members
 
-        public System.Collections.Generic.Dictionary<int, P2pTaskInfo> P2pList {
+        public Dictionary<int, P2pTaskInfo> P2pList {
             get {
                 return this._p2pList;
             }
@@ -418,8 +418,7 @@ namespace P2PDownload {
         private void DeleteFile(P2pTaskInfo info) {
             // Deletion runs on a BackgroundWorker, so the caller does not wait. It tries up to 20
             // times, 200 ms apart (about 4 s), and stops as soon as the file is gone.
-            BackgroundWorker bwMain;
-            bwMain = new BackgroundWorker();
+            BackgroundWorker bwMain = new BackgroundWorker();
             bwMain.DoWork += new DoWorkEventHandler((sender, e) => {
                 try {
                     int count = 20;
@@ -613,8 +612,7 @@ namespace P2PDownload {
         private void DownloadFileInBackground(P2pTaskInfo info) {
             int e_result = 0;
             info.StartTime = DateTime.Now;
-            BackgroundWorker bwMain;
-            bwMain = new BackgroundWorker();
+            BackgroundWorker bwMain = new BackgroundWorker();
             bwMain.DoWork += new DoWorkEventHandler((sender, e) => {
                 try {
                     e_result = DoP2pDown(info);
