@@ -40,17 +40,17 @@ namespace P2PDownload {
         /// <summary>
         /// 最大做种心跳次数。做种超过一定时间会自动释放。
         /// </summary>
-        private static int MaxSeek = 600;
+        private static int MaxSeedTicks = 600;
 
         /// <summary>
         /// 做种心跳包时间，单位：毫秒
         /// </summary>
-        private const int SeekInterval = 5000;
+        private const int SeedInterval = 5000;
 
         /// <summary>
         /// 做种列表
         /// </summary>
-        private Dictionary<P2pTaskInfo, int> _p2pSeek;
+        private Dictionary<P2pTaskInfo, int> _p2pSeeds;
 
         private Dictionary<int, P2pTaskInfo> _p2pList;
 
@@ -67,11 +67,11 @@ namespace P2PDownload {
             this._handleMsg = IntPtr.Zero;
 
             this._timer = new System.Windows.Forms.Timer();
-            this._timer.Interval = SeekInterval;
+            this._timer.Interval = SeedInterval;
             this._timer.Tick += new EventHandler(_timer_Tick);
             this._timer.Enabled = false;
 
-            this._p2pSeek = new Dictionary<P2pTaskInfo, int>();
+            this._p2pSeeds = new Dictionary<P2pTaskInfo, int>();
             this._p2pList = new Dictionary<int, P2pTaskInfo>();
 
             this._seedPath = Path.Combine(Application.StartupPath, "P2PSeed");
@@ -89,7 +89,7 @@ namespace P2PDownload {
         /// <param name="sender"></param>
         /// <param name="e"></param>
         private void _timer_Tick(object sender, EventArgs e) {
-            if (this._p2pSeek == null || this._p2pSeek.Count == 0) {
+            if (this._p2pSeeds == null || this._p2pSeeds.Count == 0) {
                 this._timer.Stop();
             }
             else {
@@ -97,28 +97,28 @@ namespace P2PDownload {
                 // it is being enumerated.
                 List<P2pTaskInfo> removeList = new List<P2pTaskInfo>();
                 List<P2pTaskInfo> itemChangeList = new List<P2pTaskInfo>();
-                foreach (KeyValuePair<P2pTaskInfo, int> item in this._p2pSeek) {
-                    if (item.Value + 1 >= MaxSeek) {
+                foreach (KeyValuePair<P2pTaskInfo, int> item in this._p2pSeeds) {
+                    if (item.Value + 1 >= MaxSeedTicks) {
                         removeList.Add(item.Key);
                     }
                     else itemChangeList.Add(item.Key);
                 }
                 foreach (P2pTaskInfo item in itemChangeList) {
-                    this._p2pSeek[item] = this._p2pSeek[item] + 1;
+                    this._p2pSeeds[item] = this._p2pSeeds[item] + 1;
                 }
                 if (removeList.Count > 0) {
                     foreach (P2pTaskInfo item in removeList) {
                         this.StopSeed(item);
-                        this._p2pSeek.Remove(item);
+                        this._p2pSeeds.Remove(item);
                     }
                 }
-                if (this._p2pSeek.Count == 0) this._timer.Stop();
+                if (this._p2pSeeds.Count == 0) this._timer.Stop();
             }
         }
 
         #region IP2pDownload Members
 
-        public System.Collections.Generic.Dictionary<int, P2pTaskInfo> P2pList {
+        public Dictionary<int, P2pTaskInfo> P2pList {
             get {
                 return this._p2pList;
             }
@@ -143,7 +143,7 @@ namespace P2PDownload {
         public int DownFile(P2pTaskInfo info) {
             // The id is assigned here and passed to the native download, so it must be unique
             // among listed tasks.
-            int id = this.GenericId();
+            int id = this.GenerateId();
             info.ID = id;
             info.IsSync = true;
             DoDownload(info);
@@ -157,7 +157,7 @@ namespace P2PDownload {
         /// <param name="isSync">是否采用同步加载方式</param>
         /// <returns>任务ID</returns>
         public int DownFile(P2pTaskInfo info, bool isSync) {
-            int id = this.GenericId();
+            int id = this.GenerateId();
             info.ID = id;
             info.IsSync = isSync;
             DoDownload(info);
@@ -213,9 +213,9 @@ namespace P2PDownload {
             Stopwatch watch = new Stopwatch();
             watch.Start();
             bool ret = false;
-            // Converts seconds to 5-second ticks. Example: seedTimes 300 gives MaxSeek 60. Because
-            // MaxSeek is static, this affects every instance.
-            if (seedTimes > 0) MaxSeek = seedTimes / 5;
+            // Converts seconds to 5-second ticks. Example: seedTimes 300 gives MaxSeedTicks 60.
+            // Because MaxSeedTicks is static, this affects every instance.
+            if (seedTimes > 0) MaxSeedTicks = seedTimes / 5;
             try {
                 // The message window's handle is passed to the native download as hwnd, and
                 // progress arrives through its handler. The window must exist before any download
@@ -391,7 +391,7 @@ namespace P2PDownload {
             int ret = P2PInvoker.NdP2PStop(id, stopflag);
             if (ret > 0) {
                 // -199 暂停
-                this.DoDownloadComplete(info, -199);
+                this.DoDownloadComplete(info, (int)E_DOWN_RESULT.e_stop);
             }
             return ret > 0;
         }
@@ -418,8 +418,7 @@ namespace P2PDownload {
         private void DeleteFile(P2pTaskInfo info) {
             // Deletion runs on a BackgroundWorker, so the caller does not wait. It tries up to 20
             // times, 200 ms apart (about 4 s), and stops as soon as the file is gone.
-            BackgroundWorker bwMain;
-            bwMain = new BackgroundWorker();
+            BackgroundWorker bwMain = new BackgroundWorker();
             bwMain.DoWork += new DoWorkEventHandler((sender, e) => {
                 try {
                     int count = 20;
@@ -449,7 +448,7 @@ namespace P2PDownload {
         /// 生成任务ID
         /// </summary>
         /// <returns></returns>
-        private int GenericId() {
+        private int GenerateId() {
             // Returns the smallest positive integer not yet used as a key. Example: with keys 1, 2
             // and 4, it returns 3.
             int index = 1;
@@ -531,14 +530,14 @@ namespace P2PDownload {
                     info.DoDownloadProgress(e);
                 }
 
-                if (!this._p2pSeek.ContainsKey(info)) {
-                    this._p2pSeek.Add(info, 0);
+                if (!this._p2pSeeds.ContainsKey(info)) {
+                    this._p2pSeeds.Add(info, 0);
                     if (!this._timer.Enabled) this._timer.Start();
                 }
                 this.DoAssignP2pList();
             }
             else {
-                if (result == -199) {
+                if (result == (int)E_DOWN_RESULT.e_stop) {
                     if (Logger.IsLog) {
                         string logText =
                             string.Format("暂停任务任务ID:{0},url:{1} \r\n文件保存路径:{2}", info.ID, info.Url, info.SavePath);
@@ -592,7 +591,7 @@ namespace P2PDownload {
             // handled in RunWorkerCompleted. Otherwise NdP2PDown blocks the calling thread until
             // it returns.
             if (info.IsSync) {
-                this.SyncDownloadFile(info);
+                this.DownloadFileInBackground(info);
             }
             else {
                 int e_result = 0;
@@ -610,11 +609,10 @@ namespace P2PDownload {
             }
         }
 
-        private void SyncDownloadFile(P2pTaskInfo info) {
+        private void DownloadFileInBackground(P2pTaskInfo info) {
             int e_result = 0;
             info.StartTime = DateTime.Now;
-            BackgroundWorker bwMain;
-            bwMain = new BackgroundWorker();
+            BackgroundWorker bwMain = new BackgroundWorker();
             bwMain.DoWork += new DoWorkEventHandler((sender, e) => {
                 try {
                     e_result = DoP2pDown(info);
@@ -641,21 +639,21 @@ namespace P2PDownload {
             errorMsg = string.Empty;
             bool ret = false;
             switch (e_result) {
-                case 1: errorMsg = "成功"; ret = true; break;
-                case 0: errorMsg = "下载失败"; break;
-                case -200: errorMsg = "无效错误"; break;
-                case -199: errorMsg = "已暂停"; break;
-                case -198: errorMsg = "未初始化"; break;
-                case -197: errorMsg = "id已存在"; break;
-                case -196: errorMsg = "分割块失败"; break;
-                case -192: errorMsg = "连接服务器失败"; break;
-                case -191: errorMsg = "下载地址校验失败"; break;
-                case -190: errorMsg = "校验目录失败"; break;
-                case -187: errorMsg = "创建文件失败"; break;
-                case -182: errorMsg = "磁盘空间不够"; break;
-                case -181: errorMsg = "保存断点失败"; break;
-                case -180: errorMsg = "修改断点失败"; break;
-                case -184: errorMsg = "生成校验失败"; break;
+                case (int)E_DOWN_RESULT.e_success: errorMsg = "成功"; ret = true; break;
+                case (int)E_DOWN_RESULT.e_fail: errorMsg = "下载失败"; break;
+                case (int)E_DOWN_RESULT.e_max: errorMsg = "无效错误"; break;
+                case (int)E_DOWN_RESULT.e_stop: errorMsg = "已暂停"; break;
+                case (int)E_DOWN_RESULT.e_no_init: errorMsg = "未初始化"; break;
+                case (int)E_DOWN_RESULT.e_id_equal: errorMsg = "id已存在"; break;
+                case (int)E_DOWN_RESULT.e_split_block: errorMsg = "分割块失败"; break;
+                case (int)E_DOWN_RESULT.e_url_size: errorMsg = "连接服务器失败"; break;
+                case (int)E_DOWN_RESULT.e_url_fmt: errorMsg = "下载地址校验失败"; break;
+                case (int)E_DOWN_RESULT.e_check_dir: errorMsg = "校验目录失败"; break;
+                case (int)E_DOWN_RESULT.e_file_new_fail: errorMsg = "创建文件失败"; break;
+                case (int)E_DOWN_RESULT.e_space_no_enough: errorMsg = "磁盘空间不够"; break;
+                case (int)E_DOWN_RESULT.e_save_data: errorMsg = "保存断点失败"; break;
+                case (int)E_DOWN_RESULT.e_modifi_data: errorMsg = "修改断点失败"; break;
+                case (int)E_DOWN_RESULT.e_file_chk: errorMsg = "生成校验失败"; break;
                 default: errorMsg = "无效错误"; break;
             }
             return ret;
@@ -674,10 +672,9 @@ namespace P2PDownload {
                 Logger.Instance.Log(logText, true);
             }
 
-            // The arguments are nForce -1 (FORCE_ALL), the message window handle for progress, and
-            // a callback interval of 1000.
-            int e_result = P2PInvoker.NdP2PDown(info.Url, info.SavePath, info.ID, -1, this._handleMsg, IntPtr.Zero, 1000);
-            return e_result;
+            // The arguments are nForce FORCE_ALL, the message window handle for progress, and a
+            // callback interval of 1000.
+            return P2PInvoker.NdP2PDown(info.Url, info.SavePath, info.ID, P2PInvoker.FORCE_ALL, this._handleMsg, IntPtr.Zero, 1000);
         }
     }
 }
