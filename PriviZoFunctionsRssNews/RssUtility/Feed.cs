@@ -192,7 +192,7 @@ namespace PriviZo.Functions.RssNews.RssUtility
 
                 using (Stream stream = (Stream)response.GetResponseStream())
                 {
-                    string charset = Get_CH(response.ContentType ?? string.Empty).ToUpper();
+                    string charset = GetCharset(response.ContentType ?? string.Empty).ToUpper();
                     if (charset == "GBK" || charset == "GB2312")
                     {
                         StreamReader streamReader = new StreamReader(stream, Encoding.GetEncoding("GB2312"));
@@ -209,18 +209,18 @@ namespace PriviZo.Functions.RssNews.RssUtility
                         {
                             string pubDate = doc.DocumentElement["channel"].SelectSingleNode("pubDate").InnerText;
                             //去掉(GMT)
-                            string strDace = pubDate;
+                            string strDate = pubDate;
                             int tempInt = pubDate.ToLower().IndexOf("gmt");
                             if (tempInt > 0)
                             {
-                                strDace = pubDate.Substring(0, tempInt).TrimEnd();
+                                strDate = pubDate.Substring(0, tempInt).TrimEnd();
                                 tempInt = pubDate.IndexOf(" ", tempInt);
                                 if (tempInt > 0)
                                 {
-                                    strDace = strDace + pubDate.Substring(tempInt).TrimStart();
+                                    strDate = strDate + pubDate.Substring(tempInt).TrimStart();
                                 }
                             }
-                            lastModified = Convert.ToDateTime(strDace);
+                            lastModified = Convert.ToDateTime(strDate);
                         }
                         //判断如果响应的修改时间高于当前日期则返回当前日期
                         else if (DateTime.Now > responseModified)
@@ -438,15 +438,15 @@ namespace PriviZo.Functions.RssNews.RssUtility
                 channel.LastModified = DateTime.Now;
                 return 2;
             }
-            int instetNum = 80;//应该和服务一致
-            string[] threeInfos = str.Split(new string[] { "\r\n" }, StringSplitOptions.RemoveEmptyEntries);
-            if (threeInfos.Length < instetNum) instetNum = threeInfos.Length;
-            int skipInt = threeInfos.Length - instetNum;
-            for (int i = skipInt; i < threeInfos.Length; i++)
+            int loadCount = 80;//应该和服务一致
+            string[] lines = str.Split(new string[] { "\r\n" }, StringSplitOptions.RemoveEmptyEntries);
+            if (lines.Length < loadCount) loadCount = lines.Length;
+            int skipInt = lines.Length - loadCount;
+            for (int i = skipInt; i < lines.Length; i++)
             {
                 try
                 {
-                    string[] infoStrs = threeInfos[i].Split('`');
+                    string[] infoStrs = lines[i].Split('`');
                     if (infoStrs.Length == 5)
                     {
                         PriviZo.SDK.Utility.Http http = new PriviZo.SDK.Utility.Http();
@@ -494,13 +494,13 @@ namespace PriviZo.Functions.RssNews.RssUtility
                         if (readProgress != null)
                         {
                             readProgress(siteName, channel.Title, currentCount, totalCount, infoStrs[4].Substring(infoStrs[4].LastIndexOf('/')),
-                                i - skipInt, instetNum, 2);
+                                i - skipInt, loadCount, 2);
                         }
                     }//if
                     channel.LastModified = DateTime.Now;
                 }
                 catch { }
-            }//for (int i = skipInt; i < threeInfos.Length; i++)
+            }//for (int i = skipInt; i < lines.Length; i++)
             return 3;
         }
 
@@ -541,19 +541,19 @@ namespace PriviZo.Functions.RssNews.RssUtility
         /// <summary>
         /// 输入文件数据
         /// </summary>
-        private bool saveFile(string pubDate, string link, Channel channel, string title, string content, string siteaname, string channelName, bool isSystemDefine)
+        private bool saveFile(string pubDate, string link, Channel channel, string title, string content, string siteName, string channelName, bool isSystemDefine)
         {
             try
             {
                 string dateString = "(" + (pubDate.Replace(':', '_')) + ")";
-                string channelPath = StaticCheckClass.LocalNewsDic + siteaname + "\\" + channelName + "\\";
+                string channelPath = StaticCheckClass.LocalNewsDic + siteName + "\\" + channelName + "\\";
 
                 if (StaticCheckClass.isLoadImage)
                 {
-                    content = loadImages(content, dateString, channelPath, siteaname, channelName, channel);
+                    content = loadImages(content, dateString, channelPath, siteName, channelName, channel);
                 }
 
-                singleNewsName = siteaname + "/" + channelName + "/" + Common.GetLegalWinName(title + dateString + ".html");
+                singleNewsName = siteName + "/" + channelName + "/" + Common.GetLegalWinName(title + dateString + ".html");
                 string filePath = channelPath + Common.GetLegalWinName(title + dateString + ".html");
                 string cont = "<html><head><title></title></head><body><table><br /><h4>"
                     + title + "(" + pubDate + ")</h4>" + content;
@@ -581,7 +581,7 @@ namespace PriviZo.Functions.RssNews.RssUtility
         private string RelativePathConvert(Channel channel, string relativePath)
         {
             if (string.IsNullOrEmpty(channel.Link)) return string.Empty;
-            string bashPath = channel.Link.Substring(0, channel.Link.LastIndexOf('/'));
+            string basePath = channel.Link.Substring(0, channel.Link.LastIndexOf('/'));
             int srcIndex = relativePath.ToLower().IndexOf("src=");
             if (srcIndex < 0) return string.Empty;
             string subString = relativePath.Substring(srcIndex);
@@ -591,7 +591,7 @@ namespace PriviZo.Functions.RssNews.RssUtility
             int length = nextIndex - firstIndex - 1;
             subString = subString.Substring(firstIndex + 1, length);
 
-            return bashPath + subString;
+            return basePath + subString;
         }
 
         /// <summary>
@@ -667,11 +667,11 @@ namespace PriviZo.Functions.RssNews.RssUtility
         /// </summary>
         /// <param name="s"></param>
         /// <returns></returns>
-        private string Get_CH(string s)
+        private string GetCharset(string s)
         {
-            int tempch = s.IndexOf("charset=") + 8;
-            if (tempch < 8) return string.Empty;
-            return s.Substring(tempch, s.Length - tempch);
+            int charsetStart = s.IndexOf("charset=") + 8;
+            if (charsetStart < 8) return string.Empty;
+            return s.Substring(charsetStart, s.Length - charsetStart);
         }
 
         /// <summary>
