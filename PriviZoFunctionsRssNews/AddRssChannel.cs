@@ -118,7 +118,7 @@ namespace PriviZo.Functions.RssNews
         /// </summary>
         public string FunctionInfo
         {
-            get { return ""; ; }
+            get { return ""; }
         }
 
 
@@ -129,7 +129,7 @@ namespace PriviZo.Functions.RssNews
         {
             get
             {
-                return ""; ;
+                return "";
             }
         }
 

@@ -190,7 +190,7 @@ namespace PriviZo.Functions.RssNews.RssUtility
                 DateTime responseModified = response.LastModified;
                 DateTime lastModified;
 
-                using (Stream stream = (Stream)response.GetResponseStream())
+                using (Stream stream = response.GetResponseStream())
                 {
                     string charset = GetCharset(response.ContentType ?? string.Empty).ToUpper();
                     if (charset == "GBK" || charset == "GB2312")

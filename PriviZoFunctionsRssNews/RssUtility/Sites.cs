@@ -386,7 +386,7 @@ namespace PriviZo.Functions.RssNews.RssUtility
                     // when they are missing, but only railing and image folders are created
                     // explicitly. Channel folders rely on CopyToPhone or CreateDirectory creating
                     // parents.
-                    iniFileContent += StaticCheckClass.iPhoneNewsPath + '\t'.ToString() + "501\r\n";
+                    iniFileContent += StaticCheckClass.iPhoneNewsPath + '\t' + "501\r\n";
                 }
 
             }
@@ -401,7 +401,7 @@ namespace PriviZo.Functions.RssNews.RssUtility
                 {
                     if (!StaticCheckClass.ndMobile.Exists(tmlPath))//不存在目录
                     {
-                        iniFileContent += tmlPath + '\t'.ToString() + "501\r\n";
+                        iniFileContent += tmlPath + '\t' + "501\r\n";
                     }
 
                 }
@@ -421,7 +421,7 @@ railing.Name + "/";
                         if (!StaticCheckClass.ndMobile.Exists(tmlRailingPath))//不存在目录
                         {
                             StaticCheckClass.ndMobile.CreateDirectory(tmlRailingPath);
-                            iniFileContent += tmlRailingPath + '\t'.ToString() + "501\r\n";
+                            iniFileContent += tmlRailingPath + '\t' + "501\r\n";
                         }
 
                     }
@@ -465,7 +465,7 @@ railing.Name + "/";
                                         // Every directory and file created on the device is
                                         // recorded as a tab-separated line. The whole list is
                                         // passed to Chown once at the end.
-                                        iniFileContent += tmlRailingPath + iphoneFileName + '\t'.ToString() + "501\r\n";
+                                        iniFileContent += tmlRailingPath + iphoneFileName + '\t' + "501\r\n";
                                         if (UploadProgress != null)
                                         {
                                             UploadProgress(railing.Name, file.Name, fileCurrentCount, files.Length, false);
@@ -506,7 +506,7 @@ railing.Name + "/";
                                 if (!StaticCheckClass.ndMobile.Exists(tmlImageDicPath))//不存在图片目录
                                 {
                                     StaticCheckClass.ndMobile.CreateDirectory(tmlImageDicPath);
-                                    iniFileContent += tmlImageDicPath + '\t'.ToString() + "501\r\n";
+                                    iniFileContent += tmlImageDicPath + '\t' + "501\r\n";
                                 }
 
                             }
@@ -530,7 +530,7 @@ railing.Name + "/";
                                             {
                                                 //复制文件到掌上电脑上
                                                 StaticCheckClass.ndMobile.CopyToPhone(imageFile.FullName, tmlImageDicPath + imageFile.Name);
-                                                iniFileContent += tmlImageDicPath + imageFile.Name + '\t'.ToString() + "501\r\n";
+                                                iniFileContent += tmlImageDicPath + imageFile.Name + '\t' + "501\r\n";
                                                 if (UploadProgress != null)
                                                 {
                                                     UploadProgress(railing.Name, imageFile.Name, fileCurrentCount, imageFiles.Length, true);
