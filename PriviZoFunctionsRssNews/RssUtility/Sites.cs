@@ -195,38 +195,38 @@ namespace PriviZo.Functions.RssNews.RssUtility
           // unplugged during the walk.
           if(StaticCheckClass.ndMobile.IsConnected)
           {
-            string[] peds = StaticCheckClass.ndMobile.GetDirectories(StaticCheckClass.iPhoneNewsPath);
+            string[] channelDirs = StaticCheckClass.ndMobile.GetDirectories(StaticCheckClass.iPhoneNewsPath);
             
-            foreach (string pd in peds)
+            foreach (string channelDir in channelDirs)
             {
                 if (StaticCheckClass.ndMobile.IsConnected)
                 {
-                    string[] tml = StaticCheckClass.ndMobile.GetDirectories(StaticCheckClass.iPhoneNewsPath + pd + "/");
+                    string[] railingDirs = StaticCheckClass.ndMobile.GetDirectories(StaticCheckClass.iPhoneNewsPath + channelDir + "/");
 
-                    foreach (string td in tml)
+                    foreach (string railingDir in railingDirs)
                     {
                         if (StaticCheckClass.ndMobile.IsConnected)
                         {
-                            string[] fls = StaticCheckClass.ndMobile.GetFiles(
-                                    StaticCheckClass.iPhoneNewsPath + pd + "/" + td + "/");
+                            string[] files = StaticCheckClass.ndMobile.GetFiles(
+                                    StaticCheckClass.iPhoneNewsPath + channelDir + "/" + railingDir + "/");
                             //是否可以删除该文件夹
                             bool blnCanDel = true;
 
-                            foreach (string fl in fls)
+                            foreach (string file in files)
                             {
                                 //只检查扩展名为txt ，html的文件
-                                if (fl.Trim().ToLower().EndsWith(".txt") || fl.Trim().ToLower().EndsWith(".html"))
+                                if (file.Trim().ToLower().EndsWith(".txt") || file.Trim().ToLower().EndsWith(".html"))
                                 {
-                                    if (IsFileOutTime(fl))
+                                    if (IsFileOutTime(file))
                                     {
                                         #region 删除文件
                                         if (StaticCheckClass.ndMobile.IsConnected)
                                         {
-                                            StaticCheckClass.ndMobile.DeleteFile(StaticCheckClass.iPhoneNewsPath + pd + "/" +
-                                                        td + "/" + fl);
+                                            StaticCheckClass.ndMobile.DeleteFile(StaticCheckClass.iPhoneNewsPath + channelDir + "/" +
+                                                        railingDir + "/" + file);
                                             if (this.DeleteProgress != null)
                                             {
-                                                this.DeleteProgress(td, fl);
+                                                this.DeleteProgress(railingDir, file);
                                             }
                                         }
                                         #endregion
@@ -246,7 +246,7 @@ namespace PriviZo.Functions.RssNews.RssUtility
                             {
                                 if (StaticCheckClass.ndMobile.IsConnected)
                                 {
-                                    StaticCheckClass.ndMobile.DeleteDirectory(StaticCheckClass.iPhoneNewsPath + pd + "/" + td, true);
+                                    StaticCheckClass.ndMobile.DeleteDirectory(StaticCheckClass.iPhoneNewsPath + channelDir + "/" + railingDir, true);
                                 }
 
                             }
@@ -254,13 +254,13 @@ namespace PriviZo.Functions.RssNews.RssUtility
                             // This check runs even after the folder has just been deleted. In that
                             // case it finds nothing, and only surviving folders have their old
                             // images pruned.
-                            if (StaticCheckClass.ndMobile.Exists(StaticCheckClass.iPhoneNewsPath + pd +
-                            "/" + td + "/NdImages/"))
+                            if (StaticCheckClass.ndMobile.Exists(StaticCheckClass.iPhoneNewsPath + channelDir +
+                            "/" + railingDir + "/NdImages/"))
                             {
                                 //删除文件夹中的图片文件
-                                string[] fils = StaticCheckClass.ndMobile.GetFiles(StaticCheckClass.iPhoneNewsPath + pd +
-                            "/" + td + "/NdImages/");
-                                foreach (string f in fils)
+                                string[] imageFiles = StaticCheckClass.ndMobile.GetFiles(StaticCheckClass.iPhoneNewsPath + channelDir +
+                            "/" + railingDir + "/NdImages/");
+                                foreach (string f in imageFiles)
                                 {
                                     if (f.Trim().ToLower().EndsWith(".jpg") || f.Trim().ToLower().EndsWith(".png"))
                                     {
@@ -269,8 +269,8 @@ namespace PriviZo.Functions.RssNews.RssUtility
                                             #region 删除文件
                                             // Unlike the text files, image deletions raise no
                                             // DeleteProgress event.
-                                            StaticCheckClass.ndMobile.DeleteFile(StaticCheckClass.iPhoneNewsPath + pd + "/" +
-                                                        td + "/NdImages/" + f);
+                                            StaticCheckClass.ndMobile.DeleteFile(StaticCheckClass.iPhoneNewsPath + channelDir + "/" +
+                                                        railingDir + "/NdImages/" + f);
                                             #endregion
                                         }
                                     }
@@ -375,7 +375,7 @@ namespace PriviZo.Functions.RssNews.RssUtility
             DirectoryInfo[] rssChannels = rssnewsDic.GetDirectories();
             bool isUpLoaded = false;
             string strRst = "\r\n===========================================================\r\n";
-            string strstrChannel = "\r\n--------------------------------------------\r\n";
+            string strRailingSeparator = "\r\n--------------------------------------------\r\n";
             string strResult = string.Format(StaticCheckClass.ndResource.Language.GetString("RssLatestNews.UpdateContent")+"( Time: {0} )", DateTime.Now.ToLocalTime());
             string iniFileContent = string.Empty;
             if (StaticCheckClass.ndMobile.IsConnected)
@@ -396,12 +396,12 @@ namespace PriviZo.Functions.RssNews.RssUtility
             }
             for (int i = 0; i < rssChannels.Length; i++)
             {
-                string tmlPath = StaticCheckClass.iPhoneNewsPath + rssChannels[i].Name + "/";
+                string phoneChannelPath = StaticCheckClass.iPhoneNewsPath + rssChannels[i].Name + "/";
                 if (StaticCheckClass.ndMobile.IsConnected)
                 {
-                    if (!StaticCheckClass.ndMobile.Exists(tmlPath))//不存在目录
+                    if (!StaticCheckClass.ndMobile.Exists(phoneChannelPath))//不存在目录
                     {
-                        iniFileContent += tmlPath + '\t' + "501\r\n";
+                        iniFileContent += phoneChannelPath + '\t' + "501\r\n";
                     }
 
                 }
@@ -413,15 +413,15 @@ namespace PriviZo.Functions.RssNews.RssUtility
                 foreach (DirectoryInfo railing in railings)
                 {
                     string strRailings = string.Empty;
-                    string tmlRailingPath = tmlPath +
+                    string phoneRailingPath = phoneChannelPath +
 railing.Name + "/";
 
                     if (StaticCheckClass.ndMobile.IsConnected)
                     {
-                        if (!StaticCheckClass.ndMobile.Exists(tmlRailingPath))//不存在目录
+                        if (!StaticCheckClass.ndMobile.Exists(phoneRailingPath))//不存在目录
                         {
-                            StaticCheckClass.ndMobile.CreateDirectory(tmlRailingPath);
-                            iniFileContent += tmlRailingPath + '\t' + "501\r\n";
+                            StaticCheckClass.ndMobile.CreateDirectory(phoneRailingPath);
+                            iniFileContent += phoneRailingPath + '\t' + "501\r\n";
                         }
 
                     }
@@ -453,7 +453,7 @@ railing.Name + "/";
                                     {
                                         iphoneFileName = iphoneFileName.Substring(0, 70) + iphoneFileName.Substring(iphoneFileName.Length - 30);
                                     }
-                                    if (!StaticCheckClass.ndMobile.Exists(tmlRailingPath + iphoneFileName))
+                                    if (!StaticCheckClass.ndMobile.Exists(phoneRailingPath + iphoneFileName))
                                     {
                                         // The summary line is the name up to its last '('. A name
                                         // without '(' throws here, and the empty catch below skips
@@ -461,11 +461,11 @@ railing.Name + "/";
                                         strRailings += "        " + file.Name.Remove(file.Name.LastIndexOf('(')) + "\r\n";
                                         //复制文件到掌上电脑上
                                         ChangeNewsImagePath(file.FullName);
-                                        StaticCheckClass.ndMobile.CopyToPhone(file.FullName, tmlRailingPath + iphoneFileName);
+                                        StaticCheckClass.ndMobile.CopyToPhone(file.FullName, phoneRailingPath + iphoneFileName);
                                         // Every directory and file created on the device is
                                         // recorded as a tab-separated line. The whole list is
                                         // passed to Chown once at the end.
-                                        iniFileContent += tmlRailingPath + iphoneFileName + '\t' + "501\r\n";
+                                        iniFileContent += phoneRailingPath + iphoneFileName + '\t' + "501\r\n";
                                         if (UploadProgress != null)
                                         {
                                             UploadProgress(railing.Name, file.Name, fileCurrentCount, files.Length, false);
@@ -485,12 +485,12 @@ railing.Name + "/";
                     {
                         channelExistNews = true;
                         isUpLoaded = true;
-                        strChannel += strstrChannel
+                        strChannel += strRailingSeparator
 
                                 + "    "
                                 + StaticCheckClass.ndResource.Language.GetString("RssLatestNews.Railing")
                                 + railing.Name
-                                + strstrChannel
+                                + strRailingSeparator
                                 + strRailings;
                     }
 
@@ -499,14 +499,14 @@ railing.Name + "/";
                     {
                         try
                         {
-                            string tmlImageDicPath = tmlRailingPath + imageDic.Name + "/";
+                            string phoneImageDicPath = phoneRailingPath + imageDic.Name + "/";
 
                             if (StaticCheckClass.ndMobile.IsConnected)
                             {
-                                if (!StaticCheckClass.ndMobile.Exists(tmlImageDicPath))//不存在图片目录
+                                if (!StaticCheckClass.ndMobile.Exists(phoneImageDicPath))//不存在图片目录
                                 {
-                                    StaticCheckClass.ndMobile.CreateDirectory(tmlImageDicPath);
-                                    iniFileContent += tmlImageDicPath + '\t' + "501\r\n";
+                                    StaticCheckClass.ndMobile.CreateDirectory(phoneImageDicPath);
+                                    iniFileContent += phoneImageDicPath + '\t' + "501\r\n";
                                 }
 
                             }
@@ -526,11 +526,11 @@ railing.Name + "/";
                                         if (StaticCheckClass.ndMobile.IsConnected)
                                         {
                                             //不知道当前文件是否已经过时，每一文件都判断，判断文件是否存在，不存在就复制到掌上电脑上
-                                            if (!StaticCheckClass.ndMobile.Exists(tmlImageDicPath + imageFile.Name))
+                                            if (!StaticCheckClass.ndMobile.Exists(phoneImageDicPath + imageFile.Name))
                                             {
                                                 //复制文件到掌上电脑上
-                                                StaticCheckClass.ndMobile.CopyToPhone(imageFile.FullName, tmlImageDicPath + imageFile.Name);
-                                                iniFileContent += tmlImageDicPath + imageFile.Name + '\t' + "501\r\n";
+                                                StaticCheckClass.ndMobile.CopyToPhone(imageFile.FullName, phoneImageDicPath + imageFile.Name);
+                                                iniFileContent += phoneImageDicPath + imageFile.Name + '\t' + "501\r\n";
                                                 if (UploadProgress != null)
                                                 {
                                                     UploadProgress(railing.Name, imageFile.Name, fileCurrentCount, imageFiles.Length, true);
