@@ -54,10 +54,10 @@ namespace PriviZo.Functions.RssNews.RssUtility
             if (succ)
             {
                 StreamReader r = new StreamReader(iniFile, Encoding.UTF8);
-                string strr = r.ReadToEnd();
+                string iniText = r.ReadToEnd();
                 r.Close();
 
-                string[] rows = strr.Split(new string[] { "\r\n" }, StringSplitOptions.RemoveEmptyEntries);
+                string[] rows = iniText.Split(new string[] { "\r\n" }, StringSplitOptions.RemoveEmptyEntries);
                 channels = new ChannelCollection();
 
                 bool first = true;
@@ -109,12 +109,12 @@ namespace PriviZo.Functions.RssNews.RssUtility
                     channels.Site = siteName;
                     string all = IniClass.GetIniSectionAllKey(one, StaticCheckClass.LocalUserDefineChannelPath);
                     string[] allKeys = all.Split(new string[] { "\0" }, StringSplitOptions.RemoveEmptyEntries);
-                    foreach (string one2 in allKeys)
+                    foreach (string channelTitle in allKeys)
                     {
-                        string val = IniClass.GetIniSectionKey(one, one2, StaticCheckClass.LocalUserDefineChannelPath);
+                        string val = IniClass.GetIniSectionKey(one, channelTitle, StaticCheckClass.LocalUserDefineChannelPath);
                         if (val.Trim() != string.Empty)
                         {
-                            channels.Add(new Channel(one2, val));
+                            channels.Add(new Channel(channelTitle, val));
                         }
                     }
                     channels.IsSystem = false;

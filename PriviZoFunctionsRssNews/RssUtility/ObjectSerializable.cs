@@ -71,10 +71,10 @@ namespace PriviZo.Functions.RssNews.RssUtility
                 string[] siteDirs = StaticCheckClass.ndMobile.GetDirectories(StaticCheckClass.iPhoneNewsPath);
                 foreach (string siteDir in siteDirs)
                 {
-                    string[] chanelDirs = StaticCheckClass.ndMobile.GetDirectories(StaticCheckClass.iPhoneNewsPath + siteDir + "/");
-                    foreach (string chanelDir in chanelDirs)
+                    string[] channelDirs = StaticCheckClass.ndMobile.GetDirectories(StaticCheckClass.iPhoneNewsPath + siteDir + "/");
+                    foreach (string channelDir in channelDirs)
                     {
-                        string[] files = StaticCheckClass.ndMobile.GetFiles(StaticCheckClass.iPhoneNewsPath + siteDir + "/" + chanelDir + "/");
+                        string[] files = StaticCheckClass.ndMobile.GetFiles(StaticCheckClass.iPhoneNewsPath + siteDir + "/" + channelDir + "/");
                         foreach (string f in files)
                         {
                             if (f.EndsWith(".html"))
@@ -85,8 +85,8 @@ namespace PriviZo.Functions.RssNews.RssUtility
                                     var t = f.Substring(0, f.LastIndexOf('('));
                                     var dt = DateTime.Parse(f.Substring(f.LastIndexOf('(') + 1, f.LastIndexOf(')') - f.LastIndexOf('(') - 1).Replace('_', ':'));
                                     long size = StaticCheckClass.ndMobile.FileSize(StaticCheckClass.iPhoneNewsPath + siteDir + "/"
-                                        + chanelDir + "/" + f);
-                                    StaticCheckClass.rssDb.InsertRss(t,"", siteDir + "/" + chanelDir + "/" + f, dt, chanelDir, siteDir, (int)size, string.Empty);
+                                        + channelDir + "/" + f);
+                                    StaticCheckClass.rssDb.InsertRss(t,"", siteDir + "/" + channelDir + "/" + f, dt, channelDir, siteDir, (int)size, string.Empty);
                                 }
                                 catch { }
                             }
