@@ -14,7 +14,7 @@ namespace PriviZo.Windows.Forms
     }
 
     /// <summary>
-    /// 语言文字，取自手机库(009)的Language模块
+    /// 语言文字，取自手机库PriviZoMobileiPhone的Language模块
     /// </summary>
     public class LanguageResource
     {
