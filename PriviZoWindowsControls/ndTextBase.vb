@@ -51,8 +51,8 @@ Public Class ndTextBase
   Public Sub New()
     InitializeComponent()
     AddHandler MyBase.GotFocus, AddressOf ndTextBase_GotFocus
-    AddHandler MyBase.Validated, AddressOf m_TextBox_Validated
-    AddHandler MyBase.Validating, AddressOf m_TextBox_Validating
+    AddHandler MyBase.Validated, AddressOf ndTextBase_Validated
+    AddHandler MyBase.Validating, AddressOf ndTextBase_Validating
     AddHandler MyBase.VisibleChanged, AddressOf ndTextBase_VisibleChanged
   End Sub
 
@@ -479,11 +479,11 @@ Public Class ndTextBase
     m_TextBox.Focus()
   End Sub
 
-  Private Sub m_TextBox_Validating(ByVal sender As Object, ByVal e As CancelEventArgs)
+  Private Sub ndTextBase_Validating(ByVal sender As Object, ByVal e As CancelEventArgs)
     RaiseEvent Validating(Me, e)
   End Sub
 
-  Private Sub m_TextBox_Validated(ByVal sender As Object, ByVal e As EventArgs)
+  Private Sub ndTextBase_Validated(ByVal sender As Object, ByVal e As EventArgs)
     RaiseEvent Validated(Me, e)
   End Sub
 
