@@ -263,7 +263,7 @@ Partial Public Class ndProgressBar
         Dim r As Rectangle = ClientRectangle
         ' The fraction filled: Value between Minimum and Maximum, kept within 0 to 1.
         Dim fraction As Double = 0
-        If mMaxValue > mMinValue Then fraction = Math.Max(0, Math.Min(1, (mValue - mMinValue) / CDbl(mMaxValue - mMinValue)))
+        If mMaxValue > mMinValue Then fraction = Math.Max(0, Math.Min(1, (mValue - mMinValue) / (mMaxValue - mMinValue)))
         Dim filled As New Rectangle(0, 0, CInt(r.Width * fraction), r.Height)
         Using b As New SolidBrush(mBackgroundColor)
             g.FillRectangle(b, r)
