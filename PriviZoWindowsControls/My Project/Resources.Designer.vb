@@ -16,7 +16,7 @@ Namespace My.Resources
         End Property
 
         ''' <summary>
-        ''' The picture of ndTextBase's first side button (the date button); a blank placeholder.
+        ''' The picture of ndTextBase's first side button (the date button), blank, 16 by 16 pixels.
         ''' </summary>
         Friend ReadOnly Property NDDate() As Global.System.Drawing.Bitmap
             Get
