@@ -1,7 +1,7 @@
 Imports System.Threading
 Imports System.IO
 Imports System.Timers
-Imports DriverDetchor
+Imports DriverDetector
 
 
 Partial Friend Class iPhone
@@ -14,12 +14,12 @@ Partial Friend Class iPhone
 	Private drn2 As DeviceRestoreNotificationCallback
 	Private drn3 As DeviceRestoreNotificationCallback
 	Private drn4 As DeviceRestoreNotificationCallback
-	Private m_DeviceDetchorMsg As DriverDetchor.MSG_X
+	Private m_DeviceDetectorMsg As DriverDetector.MSG_X
 
 
-	Public Sub m_DeviceDetchorMsg_OnDriverDetch(ByVal driInfo As DriverDetchor.DriverInfo)
+	Public Sub m_DeviceDetectorMsg_OnDriverDetect(ByVal driInfo As DriverDetector.DriverInfo)
 
-		Dim drvType As DriverDetchor.DriverType = driInfo.DriverType
+		Dim drvType As DriverDetector.DriverType = driInfo.DriverType
 		If drvType = 0 Then
 		End If
 	End Sub

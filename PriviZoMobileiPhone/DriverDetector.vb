@@ -1,7 +1,7 @@
 ''' <summary>
 ''' The driver detector's types that iPhone names: the message window, the detected driver and its kind.
 ''' </summary>
-Namespace Global.DriverDetchor
+Namespace Global.DriverDetector
 	Friend Class MSG_X
 	End Class
 
