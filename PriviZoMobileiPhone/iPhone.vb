@@ -20,7 +20,7 @@ Partial Friend Class iPhone
 	Public Sub m_DeviceDetectorMsg_OnDriverDetect(ByVal driInfo As DriverDetector.DriverInfo)
 
 		Dim drvType As DriverDetector.DriverType = driInfo.DriverType
-		If drvType = 0 Then
+		If drvType = DriverType.Unknown Then
 		End If
 	End Sub
 
