@@ -10,10 +10,10 @@ Partial Friend Class iPhone
 	''' garbage collector may free them while native code still calls them.
 	''' </summary>
 	Private dnc As DeviceNotificationCallback
-	Private drn1 As DeviceRestoreNotificationCallback
-	Private drn2 As DeviceRestoreNotificationCallback
-	Private drn3 As DeviceRestoreNotificationCallback
-	Private drn4 As DeviceRestoreNotificationCallback
+	Private dfuConnectCallback As DeviceRestoreNotificationCallback
+	Private recoveryConnectCallback As DeviceRestoreNotificationCallback
+	Private dfuDisconnectCallback As DeviceRestoreNotificationCallback
+	Private recoveryDisconnectCallback As DeviceRestoreNotificationCallback
 	Private m_DeviceDetectorMsg As DriverDetector.MSG_X
 
 

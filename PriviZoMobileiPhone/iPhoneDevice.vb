@@ -108,16 +108,16 @@ Partial Friend Class iPhone
 	''' </summary>
 	Private Sub CreateNewConnection()
 		dnc = AddressOf OnDeviceNotification
-		drn1 = Sub(d) RaiseEvent DfuConnect(Me, EventArgs.Empty)
-		drn2 = Sub(d) RaiseEvent RecoveryModeEnter(Me, EventArgs.Empty)
-		drn3 = Sub(d) RaiseEvent DfuDisconnect(Me, EventArgs.Empty)
-		drn4 = Sub(d) RaiseEvent RecoveryModeLeave(Me, EventArgs.Empty)
+		dfuConnectCallback = Sub(d) RaiseEvent DfuConnect(Me, EventArgs.Empty)
+		recoveryConnectCallback = Sub(d) RaiseEvent RecoveryModeEnter(Me, EventArgs.Empty)
+		dfuDisconnectCallback = Sub(d) RaiseEvent DfuDisconnect(Me, EventArgs.Empty)
+		recoveryDisconnectCallback = Sub(d) RaiseEvent RecoveryModeLeave(Me, EventArgs.Empty)
 		Dim notification As IntPtr
 		SyncLock subscribed
 			subscribed.Add(Me)
 		End SyncLock
 		AMDeviceNotificationSubscribe(dnc, 0, 0, 0, notification)
-		AMRestoreRegisterForDeviceNotifications(drn1, drn2, drn3, drn4, 0, IntPtr.Zero)
+		AMRestoreRegisterForDeviceNotifications(dfuConnectCallback, recoveryConnectCallback, dfuDisconnectCallback, recoveryDisconnectCallback, 0, IntPtr.Zero)
 	End Sub
 
 	Private Sub OnDeviceNotification(ByRef info As AMDeviceNotificationCallbackInfo)
