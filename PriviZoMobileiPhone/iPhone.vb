@@ -80,7 +80,7 @@ Partial Friend Class iPhone
 		End Try
 	End Sub
 
-	Private WaitInstrallingTime As System.Timers.Timer
+	Private WaitInstallingTime As System.Timers.Timer
 	Private m_AppCallBack As StoryRuningProgressHandler
 	Private m_installArgs As StoryRuningProgressEventArgs
 
@@ -170,16 +170,16 @@ Partial Friend Class iPhone
 	''' Stores a progress callback with its start, end and maximum values and a message. All of them
 	''' are fixed at construction.
 	''' </summary>
-	Friend Class InatallCallBackClass
+	Friend Class InstallCallBackClass
 		Private callBack As StoryRuningProgressHandler
-		Private StarValue As Integer
+		Private StartValue As Integer
 		Private EndValue As Integer
 		Private m_maxValue As Integer
 		Private m_strinfo As String = String.Empty
 
-		Public Sub New(ByVal m_callback As StoryRuningProgressHandler, ByVal mStarValue As Integer, ByVal mEndValue As Integer, ByVal maxValue As Integer, ByVal strInfo As String)
+		Public Sub New(ByVal m_callback As StoryRuningProgressHandler, ByVal mStartValue As Integer, ByVal mEndValue As Integer, ByVal maxValue As Integer, ByVal strInfo As String)
 			callBack = m_callback
-			StarValue = mStarValue
+			StartValue = mStartValue
 			EndValue = mEndValue
 			m_maxValue = maxValue
 			m_strinfo = strInfo
@@ -189,16 +189,16 @@ Partial Friend Class iPhone
 	Private TransferNum As Integer
 	Private TransferNumEd As Integer = 0
 	Private lastTransferNumEd As Integer = 0
-	Private WaitInstrallTime As Integer = 5000
+	Private WaitInstallTime As Integer = 5000
 	''' <summary>
 	''' 4 * 60 evaluates to 240.
 	''' </summary>
-	Private WaitInstrallMaxTime As Integer = 4 * 60
+	Private WaitInstallMaxTime As Integer = 4 * 60
 
 
-	Private WaitInstrallTimed As Integer = 0
+	Private WaitInstallTimed As Integer = 0
 
-	Private InatallCallBack As InatallCallBackClass = Nothing
+	Private InstallCallBack As InstallCallBackClass = Nothing
 
 	Private Sub OnTimedEvent(ByVal source As Object, ByVal e As ElapsedEventArgs)
 	End Sub
