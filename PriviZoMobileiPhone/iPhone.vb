@@ -44,7 +44,7 @@ Partial Friend Class iPhone
 	''' Shared, so all instances see one value. It holds an iTunesVersionType, and while unset it
 	''' reads as iTunes92, the enum's zero value.
 	''' </summary>
-	Public Shared IsiTunesVersionOver91 As iTunesVersionType
+	Public Shared iTunesVersionKind As iTunesVersionType
 
 
 #End Region
