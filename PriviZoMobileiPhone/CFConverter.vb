@@ -105,8 +105,7 @@ Public Class CFConverter
 		Get
 			Dim hModule As IntPtr = LoadLibrary("CoreFoundation.dll")
 			Dim trueAddress As IntPtr = GetProcAddress(hModule, "kCFBooleanTrue")
-			Dim trueIntPtr As IntPtr = Marshal.ReadIntPtr(trueAddress)
-			Return trueIntPtr
+			Return Marshal.ReadIntPtr(trueAddress)
 		End Get
 	End Property
 
@@ -114,8 +113,7 @@ Public Class CFConverter
 		Get
 			Dim hModule As IntPtr = LoadLibrary("CoreFoundation.dll")
 			Dim falseAddress As IntPtr = GetProcAddress(hModule, "kCFBooleanFalse")
-			Dim falseIntPtr As IntPtr = Marshal.ReadIntPtr(falseAddress)
-			Return falseIntPtr
+			Return Marshal.ReadIntPtr(falseAddress)
 		End Get
 	End Property
 
@@ -126,9 +124,8 @@ Public Class CFConverter
 	Friend Shared ReadOnly Property kCFAllocatorSystemDefault() As IntPtr
 		Get
 			Dim hModule As IntPtr = LoadLibrary("CoreFoundation.dll")
-			Dim falseAddress As IntPtr = GetProcAddress(hModule, "kCFAllocatorSystemDefault")
-			Dim falseIntPtr As IntPtr = Marshal.ReadIntPtr(falseAddress)
-			Return falseIntPtr
+			Dim allocatorAddress As IntPtr = GetProcAddress(hModule, "kCFAllocatorSystemDefault")
+			Return Marshal.ReadIntPtr(allocatorAddress)
 		End Get
 	End Property
 
