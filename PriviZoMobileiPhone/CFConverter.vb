@@ -10,12 +10,12 @@ Public Class CFConverter
 	''' </summary>
 	<StructLayout(LayoutKind.Sequential, Size:=8)> _
 	Private Structure CFRange
-		Public min As Integer
-		Public max As Integer
+		Public location As Integer
+		Public length As Integer
 
-		Public Sub New(ByVal min As Integer, ByVal max As Integer)
-			Me.min = min
-			Me.max = max
+		Public Sub New(ByVal location As Integer, ByVal length As Integer)
+			Me.location = location
+			Me.length = length
 		End Sub
 	End Structure
 
