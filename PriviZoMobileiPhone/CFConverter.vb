@@ -43,7 +43,7 @@ Public Class CFConverter
 	''' and compares keys by pointer.
 	''' </summary>
 	<DllImport("CoreFoundation.dll", CallingConvention:=CallingConvention.Cdecl, SetLastError:=True)> _
-	Friend Shared Function CFDictionaryCreate(ByVal allocator As IntPtr, <MarshalAs(UnmanagedType.LPArray)> ByVal ptrKeys As IntPtr(), <MarshalAs(UnmanagedType.LPArray)> ByVal ptrVal As IntPtr(), ByVal count As Integer, ByVal callbackKey As IntPtr, ByVal callbackValueAs As IntPtr) As IntPtr
+	Friend Shared Function CFDictionaryCreate(ByVal allocator As IntPtr, <MarshalAs(UnmanagedType.LPArray)> ByVal ptrKeys As IntPtr(), <MarshalAs(UnmanagedType.LPArray)> ByVal ptrVal As IntPtr(), ByVal count As Integer, ByVal callbackKey As IntPtr, ByVal callbackValue As IntPtr) As IntPtr
 	End Function
 
 	''' <summary>
@@ -67,7 +67,7 @@ Public Class CFConverter
 	''' value as the number's bytes in that type (BitConverter.GetBytes of an Integer or a Double).
 	''' </summary>
 	<DllImport("CoreFoundation.dll", CallingConvention:=CallingConvention.Cdecl, SetLastError:=True)> _
-	Friend Shared Function CFNumberCreate(ByVal allocator As IntPtr, ByVal size As Integer, <MarshalAs(UnmanagedType.LPArray)> ByVal value As Byte()) As IntPtr
+	Friend Shared Function CFNumberCreate(ByVal allocator As IntPtr, ByVal numberType As Integer, <MarshalAs(UnmanagedType.LPArray)> ByVal value As Byte()) As IntPtr
 	End Function
 
 	<DllImport("CoreFoundation.dll", CallingConvention:=CallingConvention.Cdecl, SetLastError:=True)> _
@@ -181,7 +181,7 @@ Public Class CFConverter
 	''' when buf is too small.
 	''' </summary>
 	<DllImport("CoreFoundation.dll", CallingConvention:=CallingConvention.Cdecl, SetLastError:=True)> _
-	Private Shared Function CFStringGetBytes(ByVal cfStr As IntPtr, <MarshalAs(UnmanagedType.Struct)> ByVal range As CFRange, ByVal ukn1 As UInteger, ByVal ukn2 As Byte, ByVal ukn3 As Byte, ByVal buf As Byte(), ByVal bufCount As Integer, ByVal ukn4 As IntPtr) As Integer
+	Private Shared Function CFStringGetBytes(ByVal cfStr As IntPtr, <MarshalAs(UnmanagedType.Struct)> ByVal range As CFRange, ByVal encoding As UInteger, ByVal lossByte As Byte, ByVal isExternalRepresentation As Byte, ByVal buf As Byte(), ByVal bufCount As Integer, ByVal usedBufLen As IntPtr) As Integer
 	End Function
 
 	<DllImport("CoreFoundation.dll", CallingConvention:=CallingConvention.Cdecl, SetLastError:=True)> _
@@ -232,11 +232,11 @@ Public Class CFConverter
 	Public Shared Function CFNumberGetType(ByVal cfNum As IntPtr) As Integer
 	End Function
 	''' <summary>
-	''' size is a CFNumberType code, and ret must be large enough for that type. The result is
+	''' numberType is a CFNumberType code, and ret must be large enough for that type. The result is
 	''' nonzero only when the value converted without loss.
 	''' </summary>
 	<DllImport("CoreFoundation.dll", CallingConvention:=CallingConvention.Cdecl, SetLastError:=True)> _
-	Public Shared Function CFNumberGetValue(ByVal cfNum As IntPtr, ByVal size As Integer, <MarshalAs(UnmanagedType.LPArray)> ByVal ret As Byte()) As Byte
+	Public Shared Function CFNumberGetValue(ByVal cfNum As IntPtr, ByVal numberType As Integer, <MarshalAs(UnmanagedType.LPArray)> ByVal ret As Byte()) As Byte
 	End Function
 
 	''' <summary>
