@@ -113,19 +113,19 @@ Public Class PhotoInfo
 		Me.New(filePath, fileSize, Nothing)
 	End Sub
 
-	Public Sub New(ByVal filePath As String, ByVal fileSize As Long, ByVal photoShotingTime As Date)
-		Me.New(filePath, fileSize, photoShotingTime, "")
+	Public Sub New(ByVal filePath As String, ByVal fileSize As Long, ByVal photoShootingTime As Date)
+		Me.New(filePath, fileSize, photoShootingTime, "")
 	End Sub
 
-	Public Sub New(ByVal filePath As String, ByVal fileSize As Long, ByVal photoShotingTime As Date, ByVal imgageSize As String)
-		Me.New(filePath, fileSize, photoShotingTime, imgageSize, "", "")
+	Public Sub New(ByVal filePath As String, ByVal fileSize As Long, ByVal photoShootingTime As Date, ByVal imageSize As String)
+		Me.New(filePath, fileSize, photoShootingTime, imageSize, "", "")
 	End Sub
 
-	Public Sub New(ByVal filePath As String, ByVal fileSize As Long, ByVal photoShotingTime As Date, ByVal imageSize As String, ByVal strLongitude As String, ByVal strLatitude As String)
+	Public Sub New(ByVal filePath As String, ByVal fileSize As Long, ByVal photoShootingTime As Date, ByVal imageSize As String, ByVal strLongitude As String, ByVal strLatitude As String)
 		' Each non-overlapping "//" is replaced once, so "a///b" becomes "a//b". A Nothing
 		' filePath throws NullReferenceException.
 		m_FilePath = filePath.Replace("//", "/")
-		m_ShootingTime = photoShotingTime
+		m_ShootingTime = photoShootingTime
 		m_Longitude = strLongitude
 		m_Latitude = strLatitude
 		m_FileSize = fileSize
