@@ -1,7 +1,7 @@
 Imports System.Threading
 Imports System.IO
 Imports System.Timers
-Imports DriverDetchor
+Imports DriverDetector
 
 
 Partial Friend Class iPhone
@@ -10,17 +10,17 @@ Partial Friend Class iPhone
 	''' garbage collector may free them while native code still calls them.
 	''' </summary>
 	Private dnc As DeviceNotificationCallback
-	Private drn1 As DeviceRestoreNotificationCallback
-	Private drn2 As DeviceRestoreNotificationCallback
-	Private drn3 As DeviceRestoreNotificationCallback
-	Private drn4 As DeviceRestoreNotificationCallback
-	Private m_DeviceDetchorMsg As DriverDetchor.MSG_X
+	Private dfuConnectCallback As DeviceRestoreNotificationCallback
+	Private recoveryConnectCallback As DeviceRestoreNotificationCallback
+	Private dfuDisconnectCallback As DeviceRestoreNotificationCallback
+	Private recoveryDisconnectCallback As DeviceRestoreNotificationCallback
+	Private m_DeviceDetectorMsg As DriverDetector.MSG_X
 
 
-	Public Sub m_DeviceDetchorMsg_OnDriverDetch(ByVal driInfo As DriverDetchor.DriverInfo)
+	Public Sub m_DeviceDetectorMsg_OnDriverDetect(ByVal driInfo As DriverDetector.DriverInfo)
 
-		Dim drvType As DriverDetchor.DriverType = driInfo.DriverType
-		If drvType = 0 Then
+		Dim drvType As DriverDetector.DriverType = driInfo.DriverType
+		If drvType = DriverType.Unknown Then
 		End If
 	End Sub
 
@@ -44,7 +44,7 @@ Partial Friend Class iPhone
 	''' Shared, so all instances see one value. It holds an iTunesVersionType, and while unset it
 	''' reads as iTunes92, the enum's zero value.
 	''' </summary>
-	Public Shared IsiTunesVersionOver91 As iTunesVersionType
+	Public Shared iTunesVersionKind As iTunesVersionType
 
 
 #End Region
@@ -80,7 +80,7 @@ Partial Friend Class iPhone
 		End Try
 	End Sub
 
-	Private WaitInstrallingTime As System.Timers.Timer
+	Private WaitInstallingTime As System.Timers.Timer
 	Private m_AppCallBack As StoryRuningProgressHandler
 	Private m_installArgs As StoryRuningProgressEventArgs
 
@@ -170,16 +170,16 @@ Partial Friend Class iPhone
 	''' Stores a progress callback with its start, end and maximum values and a message. All of them
 	''' are fixed at construction.
 	''' </summary>
-	Friend Class InatallCallBackClass
+	Friend Class InstallCallBackClass
 		Private callBack As StoryRuningProgressHandler
-		Private StarValue As Integer
+		Private StartValue As Integer
 		Private EndValue As Integer
 		Private m_maxValue As Integer
 		Private m_strinfo As String = String.Empty
 
-		Public Sub New(ByVal m_callback As StoryRuningProgressHandler, ByVal mStarValue As Integer, ByVal mEndValue As Integer, ByVal maxValue As Integer, ByVal strInfo As String)
+		Public Sub New(ByVal m_callback As StoryRuningProgressHandler, ByVal mStartValue As Integer, ByVal mEndValue As Integer, ByVal maxValue As Integer, ByVal strInfo As String)
 			callBack = m_callback
-			StarValue = mStarValue
+			StartValue = mStartValue
 			EndValue = mEndValue
 			m_maxValue = maxValue
 			m_strinfo = strInfo
@@ -189,16 +189,16 @@ Partial Friend Class iPhone
 	Private TransferNum As Integer
 	Private TransferNumEd As Integer = 0
 	Private lastTransferNumEd As Integer = 0
-	Private WaitInstrallTime As Integer = 5000
+	Private WaitInstallTime As Integer = 5000
 	''' <summary>
 	''' 4 * 60 evaluates to 240.
 	''' </summary>
-	Private WaitInstrallMaxTime As Integer = 4 * 60
+	Private WaitInstallMaxTime As Integer = 4 * 60
 
 
-	Private WaitInstrallTimed As Integer = 0
+	Private WaitInstallTimed As Integer = 0
 
-	Private InatallCallBack As InatallCallBackClass = Nothing
+	Private InstallCallBack As InstallCallBackClass = Nothing
 
 	Private Sub OnTimedEvent(ByVal source As Object, ByVal e As ElapsedEventArgs)
 	End Sub
