@@ -29,9 +29,9 @@ Public Class ndInstaller
     Private m_7zipstate As Integer
     Private m_pxlfile As String
     Private m_is7zip As Boolean
-    Private ipaPackSoftNameInstralling As String
+    Private ipaPackSoftNameInstalling As String
     Private m_frmWaitFromOut As Boolean
-    Private InatallCallBack As ndInstaller.InatallCallBackClass
+    Private InstallCallBack As ndInstaller.InstallCallBackClass
 
     Public ReadOnly Property NdDeb_Reboot() As String
         Get
@@ -40,19 +40,19 @@ Public Class ndInstaller
     End Property
 
     ''' <summary>
-    ''' Bundles the caller's progress callback with the StarValue to EndValue window and maxValue.
+    ''' Bundles the caller's progress callback with the StartValue to EndValue window and maxValue.
     ''' All are fixed by the constructor, since nothing else writes them.
     ''' </summary>
-    Friend Class InatallCallBackClass
+    Friend Class InstallCallBackClass
         Private callBack As InstallPxlCallBack
-        Private StarValue As Integer
+        Private StartValue As Integer
         Private EndValue As Integer
         Private m_maxValue As Integer
         Private m_strinfo As String = String.Empty
 
-        Public Sub New(ByVal m_callback As InstallPxlCallBack, ByVal mStarValue As Integer, ByVal mEndValue As Integer, ByVal maxValue As Integer, ByVal strInfo As String)
+        Public Sub New(ByVal m_callback As InstallPxlCallBack, ByVal mStartValue As Integer, ByVal mEndValue As Integer, ByVal maxValue As Integer, ByVal strInfo As String)
             callBack = m_callback
-            StarValue = mStarValue
+            StartValue = mStartValue
             EndValue = mEndValue
             m_maxValue = maxValue
             ' Passing Nothing here replaces the String.Empty default, so m_strinfo can end up
